@@ -1,0 +1,53 @@
+Option Strict Off
+Option Explicit On
+
+Imports GrapeCity.ActiveReports.SectionReportModel
+Imports GrapeCity.ActiveReports.Document.Section
+
+''' <summary>
+''' 「本部へ書込み後の内容」仕入 (Mate2) の帳票。DataSource は gdtbMonitor (MakeMonitorSiireSQL)。
+''' </summary>
+Public Class rptMonitor_Siire2
+    Inherits GrapeCity.ActiveReports.SectionReport
+
+    Private ReadOnly PageHeader1 As New PageHeader
+    Private ReadOnly Detail1 As New Detail
+    Private msngLeft As Single = 0
+
+    Public Sub New(ByVal strTitleDate As String)
+        Me.PageHeader1.Height = 0.7!
+        Me.Detail1.Height = 0.18!
+        Me.Sections.Add(Me.PageHeader1)
+        Me.Sections.Add(Me.Detail1)
+
+        Me.PageHeader1.AddLabel("仕入 書込みデータ一覧", 0, 0, 5.0!).Font = New Font("ＭＳ ゴシック", 14.0!, FontStyle.Bold, GraphicsUnit.Point, CType(128, Byte))
+        Me.PageHeader1.AddLabel("受信日時 " & strTitleDate, 7.0!, 0.05!, 3.85!, TextAlignment.Right)
+
+        '仕入明細 (SITZM) の内容、品番・カラー・サイズ付き
+        Call subColumn("店番", "TENPO", 0.35!)
+        Call subColumn("区分", "KUBN", 0.25!)
+        Call subColumn("伝票日付", "DDATE", 0.6!)
+        Call subColumn("伝票", "DENP", 0.5!)
+        Call subColumn("行", "GYO", 0.25!, TextAlignment.Right)
+        Call subColumn("仕入先", "SIIRE", 0.5!)
+        Call subColumn("ＪＡＮ", "JAN", 0.85!)
+        Call subColumn("商品名", "JAN_NM", 1.2!)
+        Call subColumn("品番", "HINBAN", 0.7!)
+        Call subColumn("カラー", "COLOR", 0.5!)
+        Call subColumn("サイズ", "SSIZE", 0.4!)
+        Call subColumn("数量", "KOSU", 0.55!, TextAlignment.Right, "#,##0.##")
+        Call subColumn("原単価", "DKINN", 0.65!, TextAlignment.Right, "#,##0.##")
+        Call subColumn("原価金額", "DKEIN", 0.75!, TextAlignment.Right, "#,##0")
+        Call subColumn("売単価", "UKINN", 0.6!, TextAlignment.Right, "#,##0")
+        Call subColumn("売価金額", "UKEIN", 0.75!, TextAlignment.Right, "#,##0")
+        Call subColumn("処理日", "S_DATE", 0.6!)
+    End Sub
+
+    '見出しと明細の列を左から順に置く (位置・幅はインチ)
+    Private Sub subColumn(ByVal strTitle As String, ByVal strField As String, ByVal sngWidth As Single,
+                          Optional ByVal enmAlignment As TextAlignment = TextAlignment.Left, Optional ByVal strFormat As String = "")
+        Me.PageHeader1.AddLabel(strTitle, msngLeft, 0.45!, sngWidth, enmAlignment)
+        Me.Detail1.AddField(strField, msngLeft, 0, sngWidth, enmAlignment, strFormat)
+        msngLeft += sngWidth + 0.05!
+    End Sub
+End Class
