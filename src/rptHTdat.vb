@@ -20,8 +20,11 @@ Public Class rptHTdat
         Me.Sections.Add(Me.PageHeader1)
         Me.Sections.Add(Me.Detail1)
 
-        Me.PageHeader1.AddLabel("ハンディー受信データ一覧", 0, 0, 5.0!).Font = New Font("ＭＳ ゴシック", 14.0!, FontStyle.Bold, GraphicsUnit.Point, CType(128, Byte))
-        Me.PageHeader1.AddLabel("作成日時 " & Format(Now, "yyyy/MM/dd HH:mm"), 7.0!, 0.05!, 3.85!, TextAlignment.Right)
+        With Me.PageHeader1.AddLabel("ハンディー受信データ一覧", 0, 0, 5.0!)
+            .Font = New Font("ＭＳ ゴシック", 14.0!, FontStyle.Bold, GraphicsUnit.Point, CType(128, Byte))
+            .Height = 0.3!
+        End With
+        Me.PageHeader1.AddLabel("作成日時 " & Format(Now, "yyyy/MM/dd HH:mm"), 7.0!, 0.1!, 3.85!, TextAlignment.Right)
 
         '区分、店番、号機、汎用、JAN、数量、日付、時刻、担当、仕入先、帳合先、原価、売価と名称
         Call subColumn("区分", "KUBN", 0.25!)

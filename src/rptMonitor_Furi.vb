@@ -20,8 +20,11 @@ Public Class rptMonitor_Furi
         Me.Sections.Add(Me.PageHeader1)
         Me.Sections.Add(Me.Detail1)
 
-        Me.PageHeader1.AddLabel("振替 書込みデータ一覧", 0, 0, 5.0!).Font = New Font("ＭＳ ゴシック", 14.0!, FontStyle.Bold, GraphicsUnit.Point, CType(128, Byte))
-        Me.PageHeader1.AddLabel("受信日時 " & strTitleDate, 7.0!, 0.05!, 3.85!, TextAlignment.Right)
+        With Me.PageHeader1.AddLabel("振替 書込みデータ一覧", 0, 0, 5.0!)
+            .Font = New Font("ＭＳ ゴシック", 14.0!, FontStyle.Bold, GraphicsUnit.Point, CType(128, Byte))
+            .Height = 0.3!
+        End With
+        Me.PageHeader1.AddLabel("受信日時 " & strTitleDate, 7.0!, 0.1!, 3.85!, TextAlignment.Right)
 
         '振替 (IDOTZ) の内容
         Call subColumn("店番", "TENPO", 0.35!)

@@ -10,6 +10,8 @@ Namespace GrapeCity.ActiveReports.Printing
     Public Class Printer
         Inherits PrintDocument
 
+        Private Const mcintDpi As Integer = 200
+
         Private mobjDocument As Global.GrapeCity.ActiveReports.Document.SectionDocument
         Private mintPage As Integer
         Private mintLastPage As Integer
@@ -33,28 +35,25 @@ Namespace GrapeCity.ActiveReports.Printing
         End Sub
 
         Protected Overrides Sub OnPrintPage(ByVal e As PrintPageEventArgs)
+            Dim objPage As Global.GrapeCity.ActiveReports.Document.Section.Page
             MyBase.OnPrintPage(e)
             If mintPage > mintLastPage Then
                 e.HasMorePages = False
                 Exit Sub
             End If
-            ' ポイント単位 (1インチ = 72) で描く
-            If Environment.GetEnvironmentVariable("PRN_UNIT") = "bmp" Then
-                Dim objPage = mobjDocument.Pages(mintPage)
-                Using bmp As New Bitmap(CInt(objPage.Width * 200), CInt(objPage.Height * 200))
-                    bmp.SetResolution(200, 200)
-                    Using g As Graphics = Graphics.FromImage(bmp)
-                        g.PageUnit = GraphicsUnit.Pixel
-                        g.Clear(Color.White)
-                        objPage.Draw(g, 0, 0, 200.0!)
-                    End Using
-                    e.Graphics.PageUnit = GraphicsUnit.Point
-                    e.Graphics.DrawImage(bmp, New RectangleF(0, 0, objPage.Width * 72, objPage.Height * 72))
+            ' ページを 200dpi の画像に描いてから印刷面に貼る (Mono の libgdiplus は印刷面に直接描く
+            ' 文字の幅が画面と合わないため)。印刷面はポイント単位 (1インチ = 72)
+            objPage = mobjDocument.Pages(mintPage)
+            Using bmpPage As New Bitmap(CInt(objPage.Width * mcintDpi), CInt(objPage.Height * mcintDpi))
+                bmpPage.SetResolution(mcintDpi, mcintDpi)
+                Using g As Graphics = Graphics.FromImage(bmpPage)
+                    g.PageUnit = GraphicsUnit.Pixel
+                    g.Clear(Color.White)
+                    objPage.Draw(g, 0, 0, mcintDpi)
                 End Using
-            Else
-            e.Graphics.PageUnit = GraphicsUnit.Point
-            mobjDocument.Pages(mintPage).Draw(e.Graphics, 0, 0, 72.0!)
-            End If
+                e.Graphics.PageUnit = GraphicsUnit.Point
+                e.Graphics.DrawImage(bmpPage, New RectangleF(0, 0, objPage.Width * 72, objPage.Height * 72))
+            End Using
             mintPage += 1
             e.HasMorePages = (mintPage <= mintLastPage)
         End Sub
