@@ -53,6 +53,7 @@ Public Class frmH0601MT
         If Not strMsg = "" Then
             MessageBox.Show(strMsg, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Me.Close()
+            Exit Sub
         End If
 
         '色名称、サイズ名称情報を取得

@@ -1363,7 +1363,7 @@ Public Class frmToDB
         FileClose(intFileNumber)
         FileClose(intFileNumber2)
 
-        My.Computer.FileSystem.DeleteFile(strFileName_S, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+        FileIO.FileSystem.DeleteFile(strFileName_S, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
 
         If My.Computer.FileSystem.GetFileInfo(strTempFile).Length > 0 Then
 
@@ -1780,7 +1780,7 @@ Public Class frmToDB
         FileClose(intFileNumber2)
 
         '受信ファイルの削除
-        My.Computer.FileSystem.DeleteFile(strFileName_S, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+        FileIO.FileSystem.DeleteFile(strFileName_S, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
 
         If My.Computer.FileSystem.GetFileInfo(strTempFile).Length > 0 Then
 

@@ -249,7 +249,7 @@ Module modToDB
         With mod棚卸.glstKey_TANA
             If .Count > 0 Then
 
-                strXmlFileName = strDir & strRcvFileName.Replace("Ht.dat", "_Tana.xml")
+                strXmlFileName = strDir & strRcvFileName.Replace("Ht.dat", "_TANA.xml")
                 Dim xmlSerializer As New XmlSerializer(GetType(List(Of clsTNAT.ClsTNAT.Data_Key)))
                 Dim sw As New StreamWriter(strXmlFileName, False, New System.Text.UTF8Encoding(False))
 

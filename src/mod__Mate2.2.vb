@@ -6,7 +6,7 @@ Imports System.Threading
 ''' <summary>
 ''' Mate-II の返品。mod返品 (Mate-I) と同じ規則で1伝票分の明細をためて、
 ''' fnc返品Mate2_1伝票_Insert で書き込み、ためた内容をクリアする。
-''' 明細とバラ行には mod仕入Mate2 と同じ Mate-II 項目 (品番・色・サイズ・企画・名称など) を付加する。
+''' 明細とバラ行には mod仕入Mate2 と同じ Mate-II 項目 (品番・色・サイズ・企画など) を付加する。
 ''' </summary>
 Module mod返品Mate2
 
@@ -245,7 +245,6 @@ Module mod返品Mate2
             udtSITZ.decDKEIN = udtSITZ.decDKEI
             udtSITZ.decUKEIN = udtSITZ.decUKEI
         End If
-        udtSITZ.intchkDelete = 0
 
         'フィールドエラーと商品不在エラーをセットする
         If intErrField = 0 And intERR = 0 Then
@@ -255,7 +254,7 @@ Module mod返品Mate2
         End If
 
         'Mate-II 項目
-        Call subSetMate2項目(udtSITZ, udtSYOHN, True)
+        Call subSetMate2項目(udtSITZ, udtSYOHN)
 
         ' セット商品で個数が0以外の時
         If udtSYOHN.mintSETKUB = 1 AndAlso udtSITZ.intERR = 0 AndAlso udtSITZ.decKOSU <> 0 Then
@@ -294,7 +293,6 @@ Module mod返品Mate2
 
         Dim udtB As New clsSITZ.ClsSITZ.Data_M
         Dim intLCount As Integer
-        Dim blnSYOHN_Flg As Boolean = True                              ' 商品存在判定フラグ
         Dim blnRet As Boolean
         Dim intRet As Integer
 
@@ -322,62 +320,58 @@ Module mod返品Mate2
                 .mintTENPO = udtSYOHN.mintTENPO
                 .mlngCD = gobjSETMF.mudtSETMF(intLCount).mlngJAN
             End With
-            blnRet = gobjSYOHN.fnc商品_get()
+            ' 商品マスタに無いバラもセット明細マスタの値で追加する
+            Call gobjSYOHN.fnc商品_get()
 
-            If blnRet = True Or blnSYOHN_Flg = True Then
+            udtB.intLine = udtM.intLine                                 ' 親と同じ行
+            udtB.intMKUBN = gobjSYOHN.mudtSYOHN(0).mintSETKUB
+            udtB.intBGYO = gobjSETMF.mudtSETMF(intLCount).mintGYO
+            udtB.lngTANTO = udtM.lngTANTO
+            udtB.intMAKER = gobjSYOHN.mudtSYOHN(0).mintMAKER
+            udtB.intBUMON = gobjSYOHN.mudtSYOHN(0).mintBUMON
+            udtB.lngJAN = gobjSETMF.mudtSETMF(intLCount).mlngJAN
+            udtB.intTOKUBAI = 0
+            udtB.intHAHOU = udtM.intHAHOU
+            udtB.intITAK = gobjSYOHN.mudtSYOHN(0).mintITAK
+            udtB.intTAXKUBN = gobjSYOHN.mudtSYOHN(0).mintSIRTAX
 
-                udtB.intLine = udtM.intLine                                 ' 親と同じ行
-                udtB.intMKUBN = gobjSYOHN.mudtSYOHN(0).mintSETKUB
-                udtB.intBGYO = gobjSETMF.mudtSETMF(intLCount).mintGYO
-                udtB.lngTANTO = udtM.lngTANTO
-                udtB.intMAKER = gobjSYOHN.mudtSYOHN(0).mintMAKER
-                udtB.intBUMON = gobjSYOHN.mudtSYOHN(0).mintBUMON
-                udtB.lngJAN = gobjSETMF.mudtSETMF(intLCount).mlngJAN
-                udtB.intTOKUBAI = 0
-                udtB.intHAHOU = udtM.intHAHOU
-                udtB.intITAK = gobjSYOHN.mudtSYOHN(0).mintITAK
-                udtB.intTAXKUBN = gobjSYOHN.mudtSYOHN(0).mintSIRTAX
+            udtB.decKOSU = gobjSETMF.mudtSETMF(intLCount).mdecKOSU * udtM.decKOSU
+            udtB.decDKIN = gobjSETMF.mudtSETMF(intLCount).mdecDKIN
+            udtB.decDKINS = gobjSETMF.mudtSETMF(intLCount).mdecDKINS
+            udtB.decUKIN = gobjSETMF.mudtSETMF(intLCount).mdecUKIN
+            udtB.decUKINS = gobjSETMF.mudtSETMF(intLCount).mdecUKINS
 
-                udtB.decKOSU = gobjSETMF.mudtSETMF(intLCount).mdecKOSU * udtM.decKOSU
-                udtB.decDKIN = gobjSETMF.mudtSETMF(intLCount).mdecDKIN
-                udtB.decDKINS = gobjSETMF.mudtSETMF(intLCount).mdecDKINS
-                udtB.decUKIN = gobjSETMF.mudtSETMF(intLCount).mdecUKIN
-                udtB.decUKINS = gobjSETMF.mudtSETMF(intLCount).mdecUKINS
-
-                udtB.decDKEI = fncRound(udtB.decDKIN * udtB.decKOSU, 0, gintRound仕入_原価)
-                udtB.decDKEIS = fncRound(udtB.decDKINS * udtB.decKOSU, 0, gintRound仕入_原価)
-                udtB.decUKEI = fncRound(udtB.decUKIN * udtB.decKOSU, 0, gintRound仕入_売価)
-                udtB.decUKEIS = fncRound(udtB.decUKINS * udtB.decKOSU, 0, gintRound仕入_売価)
-                udtB.intZKOSIN = 0
-                ' N項目はセット商品(親)の課税区分に従う
-                If udtSYOHN.mintSIRTAX = 0 Then
-                    udtB.decDKINN = udtB.decDKIN
-                    udtB.decUKINN = udtB.decUKIN
-                    udtB.decDKEIN = udtB.decDKEI
-                    udtB.decUKEIN = udtB.decUKEI
-                Else
-                    udtB.decDKINN = udtB.decDKINS
-                    udtB.decUKINN = udtB.decUKINS
-                    udtB.decDKEIN = udtB.decDKEIS
-                    udtB.decUKEIN = udtB.decUKEIS
-                End If
-                udtB.intchkDelete = 0
-                If udtB.intTAXKUBN = 9 Then
-                    gobjBUMON.mudtBUMON = New clsBUMON.mclsBUMON.Data(0) {}
-                    gobjBUMON.mudtBUMON(0).mintKAISYA = gintIni会社
-                    gobjBUMON.mudtBUMON(0).mintCD = udtB.intBUMON
-                    blnRet = gobjBUMON.fnc部門_get()
-                    If blnRet = True Then
-                        udtB.intTAXKUBN = gobjBUMON.mudtBUMON(0).mintSIRTAX
-                    End If
-                End If
-
-                'Mate-II 項目 (バラの商品マスタから)
-                Call subSetMate2項目(udtB, gobjSYOHN.mudtSYOHN(0), False)
-
-                mlstBara.Add(udtB)
-
+            udtB.decDKEI = fncRound(udtB.decDKIN * udtB.decKOSU, 0, gintRound仕入_原価)
+            udtB.decDKEIS = fncRound(udtB.decDKINS * udtB.decKOSU, 0, gintRound仕入_原価)
+            udtB.decUKEI = fncRound(udtB.decUKIN * udtB.decKOSU, 0, gintRound仕入_売価)
+            udtB.decUKEIS = fncRound(udtB.decUKINS * udtB.decKOSU, 0, gintRound仕入_売価)
+            udtB.intZKOSIN = 0
+            ' N項目はセット商品(親)の課税区分に従う
+            If udtSYOHN.mintSIRTAX = 0 Then
+                udtB.decDKINN = udtB.decDKIN
+                udtB.decUKINN = udtB.decUKIN
+                udtB.decDKEIN = udtB.decDKEI
+                udtB.decUKEIN = udtB.decUKEI
+            Else
+                udtB.decDKINN = udtB.decDKINS
+                udtB.decUKINN = udtB.decUKINS
+                udtB.decDKEIN = udtB.decDKEIS
+                udtB.decUKEIN = udtB.decUKEIS
             End If
+            If udtB.intTAXKUBN = 9 Then
+                gobjBUMON.mudtBUMON = New clsBUMON.mclsBUMON.Data(0) {}
+                gobjBUMON.mudtBUMON(0).mintKAISYA = gintIni会社
+                gobjBUMON.mudtBUMON(0).mintCD = udtB.intBUMON
+                blnRet = gobjBUMON.fnc部門_get()
+                If blnRet = True Then
+                    udtB.intTAXKUBN = gobjBUMON.mudtBUMON(0).mintSIRTAX
+                End If
+            End If
+
+            'Mate-II 項目 (バラの商品マスタから)
+            Call subSetMate2項目(udtB, gobjSYOHN.mudtSYOHN(0))
+
+            mlstBara.Add(udtB)
 
         Next
 
@@ -386,16 +380,11 @@ Module mod返品Mate2
     End Function
 
     ''' <summary>
-    ''' Mate-II 項目のセット (mod仕入Mate2 の商品マスタ仕入と同じ内容)。udtM の金額・課税区分が
-    ''' 決まってから呼ぶ。blnMeisai = True (明細行) では品番マスタに無い品名を商品名とし、
-    ''' 伝票内で最初のその品番の行に品番有無フラグ (1:有 2:無) を立てる。
+    ''' Mate-II 項目のセット (mod仕入Mate2 の商品マスタ仕入と同じ内容のうち SITZM に書く項目)。
+    ''' udtM の金額・課税区分が決まってから呼ぶ。
     ''' </summary>
     Private Sub subSetMate2項目(ByRef udtM As clsSITZ.ClsSITZ.Data_M, _
-                                ByVal udtSYOHN As clsSYOHN.mclsSYOHN.Data, _
-                                ByVal blnMeisai As Boolean)
-
-        Dim strHINBAN As String
-        Dim blnSameHINBAN As Boolean
+                                ByVal udtSYOHN As clsSYOHN.mclsSYOHN.Data)
 
         '商品情報
         udtM.strHINBAN = "" & udtSYOHN.mstrHINBAN
@@ -405,10 +394,8 @@ Module mod返品Mate2
 
         'Mate-II仕入から付加
         udtM.decKKEIN = udtM.decDKEIN
-        udtM.decPKEIN = 0
         udtM.decKKEI = udtM.decDKEI
         udtM.decKKEIS = udtM.decDKEIS
-        udtM.intNDATE1 = 0
         udtM.intKIKAKCD1 = udtSYOHN.mintKIKAKCD1
         udtM.intKIKAKCD2 = udtSYOHN.mintKIKAKCD2
         udtM.intKIKAKCD3 = udtSYOHN.mintKIKAKCD3
@@ -419,7 +406,6 @@ Module mod返品Mate2
         udtM.intHINKUBN2 = udtSYOHN.mintHINKUBN2
         udtM.intGENKA = udtSYOHN.mintGENKA
         udtM.intPRES = udtSYOHN.mintPRES
-        udtM.intMGyo = 0
 
         '色・サイズ名称セット
         If gblnColorNameType = True Then
@@ -432,48 +418,10 @@ Module mod返品Mate2
         Else
             udtM.strSIZENAME = fncTrimByteSize(fncGetNM_MyTable(gdtbSIZE, udtM.intSIZENO), 10)
         End If
-        '品番区分名称・季節名称セット
-        udtM.strHINKUBNNM = fncGet品番区分名称(udtM.intHINKUBN1, udtM.intHINKUBN2)
-        udtM.strKISETUNM = fncGetNM_MyTable(gdtb季節, udtM.intKISETU)
 
-        udtM.strBUMONNM = ""
-        udtM.decTAGKOSU = 0
-        udtM.intTAG_Flag = 0
         udtM.intHINBAN_N = udtSYOHN.mintHINBAN_N
         udtM.intCOLOR_N = udtSYOHN.mintCOLOR_N
-
-        '品名 (品番マスタ、明細行で無ければ商品マスタ) と品番有無チェック
-        udtM.intHINBAN_Flag = 0
-        udtM.strNAME = ""
-        If udtM.intMAKER <> 0 And Trim(udtM.strHINBAN) <> "" Then
-            gobjHinban.mintKAISYA = gintIni会社
-            gobjHinban.mintMAKER = udtM.intMAKER
-            gobjHinban.mstrHINBAN = "" & udtM.strHINBAN
-
-            strHINBAN = udtM.strHINBAN
-            blnSameHINBAN = mlstM.Exists(Function(udt) udt.strHINBAN = strHINBAN)
-
-            If gobjHinban.Fnc品番_Check() = True Then
-                udtM.strNAME = "" & gobjHinban.mstrHINBAN_NM
-                If blnMeisai And Not blnSameHINBAN Then
-                    udtM.intHINBAN_Flag = 1
-                End If
-            ElseIf blnMeisai Then
-                udtM.strNAME = fncTrimByteSize("" & udtSYOHN.mstrNM, 30)
-                If Not blnSameHINBAN Then
-                    udtM.intHINBAN_Flag = 2
-                End If
-            End If
-        End If
-
-        udtM.intJAN_Flag = 0
         udtM.intSIRTAX = udtM.intTAXKUBN
-        udtM.intLABELNO = 0
-        udtM.intNDATE = 0
-        udtM.lngJan_Old = 0
-        udtM.decZKOSU_Old = 0
-        udtM.decZDKEI_Old = 0
-        udtM.decZUKEI_Old = 0
 
     End Sub
 

@@ -10,8 +10,16 @@ if ! mariadb --socket=.db/mysqld.sock -uroot -e 'select 1 from H0601MH.SYSTM' >/
   bash stubs/Oracle.DataAccess/server.sh load H0601MH
   mariadb --socket=.db/mysqld.sock -uroot H0601MH < stubs/db/sample.sql
 fi
+# The printer: where the machine has none, a cups-pdf queue stands in for the shop printer
+# (Debian: cups, cups-bsd, cups-client, printer-driver-cups-pdf); it writes each print to ~/PDF.
+if command -v cupsd >/dev/null; then
+  lpstat -r | grep -q "is running" || cupsd
+  [ -n "$(lpstat -e)" ] || { lpadmin -p PDF -E -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd && lpadmin -d PDF; }
+fi
 dotnet build src/H0601MH.vbproj -v q -nologo >/dev/null
 cd src/bin/Debug/net48
 export MONO_IOMAP=all
+. "$root/stubs/handheld/env.sh"   # the stand-in handheld's cable on the COM port of INI\Handy_B.xml
+handheld_env "$PWD"
 if [ -z "$DISPLAY" ]; then exec xvfb-run -a -s "-screen 0 1280x1024x24" mono H0601MH.exe "$@"; fi
 exec mono H0601MH.exe "$@"

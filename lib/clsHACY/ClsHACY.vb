@@ -78,6 +78,9 @@ Public Class ClsHACY
 
         mintM_Raed_Max = 0
         mudtM = New Data_M(0) {}
+        ' 見つからなければ発注日・発注伝票は 0 (前の行の発注を残さない)
+        udtKey.intS_DATE = 0
+        udtKey.intDENP = 0
 
         strSQL = " select S_DATE, TENPO, SIIRE, DENP, NVL(GYO,0) as GYO, NVL(MGYO,0) as MGYO" &
                  " ,NVL(MAKER,0) as MAKER, NVL(BUMON,0) as BUMON, NVL(TOKUBAI,0) as TOKUBAI" &

@@ -157,6 +157,12 @@ Public Class ClsIDOT
     ''#########################################
     Private Function Write(ByVal strSQL As String, ByVal udtM As Data_M, ByVal objTran As OracleTransaction) As Integer
         Dim objCmd As New OracleCommand(strSQL, mcnnMate)
+        Dim intPM As Integer = 1
+
+        ' 区分 11 (廃棄・振替出) は数量と金額をマイナスで持つ (売変・在庫振替の MakeSQL_IDO と同じ)
+        If mudtKey.intKUBN = 11 Then
+            intPM = -1
+        End If
 
         objCmd.Transaction = objTran
         With objCmd.Parameters
@@ -179,15 +185,15 @@ Public Class ClsIDOT
             .Add("JAN", udtM.lngJAN)
             .Add("ITAK", udtM.intITAK)
             .Add("TAXKUBN", udtM.intTAXKUBN)
-            .Add("KOSU", udtM.decKOSU)
+            .Add("KOSU", udtM.decKOSU * intPM)
             .Add("DKIN", udtM.decDKIN)
             .Add("DKINS", udtM.decDKINS)
             .Add("UKIN", udtM.decUKIN)
             .Add("UKINS", udtM.decUKINS)
-            .Add("DKEI", udtM.decDKEI)
-            .Add("DKEIS", udtM.decDKEIS)
-            .Add("UKEI", udtM.decUKEI)
-            .Add("UKEIS", udtM.decUKEIS)
+            .Add("DKEI", udtM.decDKEI * intPM)
+            .Add("DKEIS", udtM.decDKEIS * intPM)
+            .Add("UKEI", udtM.decUKEI * intPM)
+            .Add("UKEIS", udtM.decUKEIS * intPM)
             .Add("FRKUBN", udtM.intFRKUBN)
             .Add("SKUBN", udtM.intSKUBN)
             .Add("MEMO", udtM.strMEMO)

@@ -235,7 +235,9 @@ Public Class ClsSITZ
         Dim i As Integer
         Dim intCnt As Integer = 0
 
-        dtb.Reset()
+        ' Reset() は使わない (Mono では DefaultView が前の表のまま空になる)
+        dtb.Rows.Clear()
+        dtb.Columns.Clear()
 
         Try
             objCmd.CommandText = strSQL

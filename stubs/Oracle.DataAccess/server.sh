@@ -19,7 +19,7 @@ start)
   mariadbd --no-defaults --datadir="$data" --socket="$sock" --port="$port" --bind-address=127.0.0.1 \
     --user="$(id -un)" --pid-file="$data/mysqld.pid" --log-error="$data/error.log" \
     --sql-mode=ORACLE,EMPTY_STRING_IS_NULL --character-set-server=utf8mb4 --collation-server=utf8mb4_bin \
-    --lower-case-table-names=1 --skip-log-bin >/dev/null 2>&1 &
+    --lower-case-table-names=1 --skip-log-bin </dev/null >/dev/null 2>&1 3>&- 4>&- 5>&- 6>&- 7>&- 8>&- 9>&- &
   for i in $(seq 60); do client -e 'select 1' >/dev/null 2>&1 && break; sleep 1; done
   client -e "CREATE USER IF NOT EXISTS 'MATE'@'127.0.0.1' IDENTIFIED BY 'MATE'; GRANT ALL ON *.* TO 'MATE'@'127.0.0.1'"
   ;;

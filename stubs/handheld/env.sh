@@ -10,7 +10,8 @@ handheld_pair() {  # <port: 1 or COM1> <folder>
   local com=COM${1#COM} dir=$2 i
   if kill -0 "$(cat "$dir/$com.socat.pid" 2>/dev/null)" 2>/dev/null && [ -e "$dir/$com" ]; then return 0; fi
   rm -f "$dir/$com" "$dir/$com.handheld"
-  nohup socat pty,rawer,link="$dir/$com" pty,rawer,link="$dir/$com.handheld" </dev/null >/dev/null 2>&1 &
+  # (it keeps no descriptor of its caller open, such as a lock the caller holds)
+  nohup socat pty,rawer,link="$dir/$com" pty,rawer,link="$dir/$com.handheld" </dev/null >/dev/null 2>&1 3>&- 4>&- 5>&- 6>&- 7>&- 8>&- 9>&- &
   echo $! > "$dir/$com.socat.pid"
   for i in $(seq 50); do [ -e "$dir/$com" ] && [ -e "$dir/$com.handheld" ] && return 0; sleep 0.1; done
   echo "handheld: socat did not make $dir/$com" >&2; return 1
