@@ -193,6 +193,10 @@ Namespace Oracle.DataAccess.Client
                     While rdr.Read()
                         Dim objRow(rdr.FieldCount - 1) As Object
                         rdr.GetValues(objRow)
+                        For i As Integer = 0 To objRow.Length - 1
+                            ' Oracle's NUMBER keeps no scale: a DECIMAL 165.000 comes back as 165
+                            If TypeOf objRow(i) Is Decimal Then objRow(i) = DirectCast(objRow(i), Decimal) / 1.0000000000000000000000000000D
+                        Next
                         lstRows.Add(objRow)
                     End While
                     Return New OracleDataReader(strNames, lstRows)

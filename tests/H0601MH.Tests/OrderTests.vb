@@ -76,8 +76,9 @@ Public Class OrderTests
         ' 未登録と削除済は「商品未登録」でエラーデータへ。発注の行はエラー印 1 で書かれる
         Assert.Equal({"20,0012,001,00260110,4912006000097,000003,260105,093000,00007,000000,　／商品未登録,港店, ",
                       "20,0012,001,00260110,4912006000028,000004,260105,093000,00007,000000,　／商品未登録,港店, "}, result(1))
-        Assert.Equal("1", HacflRow(4912006000097L).Split("|"c)(9))
-        Assert.Equal("1", HacflRow(4912006000028L).Split("|"c)(9))
+        ' (未登録は JAN だけが残った空の商品データで、削除済は読めた商品データで)
+        Assert.Equal("2|20260110|20260105||0|0|0||7|1|0|0|0|0|3|1|" & gstrPGMID, HacflRow(4912006000097L))
+        Assert.Equal("3|20260110|20260105|廃番試験品|7|96|100|東西商事|7|1|200|216|100|108|4|1|" & gstrPGMID, HacflRow(4912006000028L))
         Assert.Equal(2, CInt(GetPrivate(frm, "mint内容不正件数")))
         ' 書けた発注行は作成済 C になり、次の送信で読まれない
         Assert.All(result(0), Sub(s) Assert.StartsWith("C20", s))
@@ -126,10 +127,10 @@ Public Class OrderTests
         ' 棚卸 3 セット: 構成品は SETMF の行順に、個数はセット当りの個数 × 3、単価は SETMF のもの
         Assert.Equal(2, CInt(CallPrivate(frm, "fncSet_WriteData", New Object() {Fields(Row("10", 12, 4912006000042L, 3, 7))})))
         Assert.Equal({"1 4912006000059 6 31 55 構成品Ａ", "2 4912006000066 3 61 87 構成品Ｂ"},
-                     TanaList("mlstBara").Select(Function(b) String.Join(" ", b.intBGYO, b.lngJAN, b.decKOSU, b.decDKIN, b.decUKINS, b.strNAME)).ToArray)
+                     TanaList("mlstBara").Select(Function(b) String.Join(" ", b.intBGYO, b.lngJAN, b.decKOSU.ToString("0.###"), b.decDKIN.ToString("0.###"), b.decUKINS.ToString("0.###"), b.strNAME)).ToArray)
         ' 親の行はセットのまま (構成品を読んでも、渡された親の商品データは変わらない)
         Dim udtM As clsTNAT.ClsTNAT.Data_M = TanaList("mlstM").Single
-        Assert.Equal("1 4912006000042 3 詰合せ試験", String.Join(" ", udtM.intMKUBN, udtM.lngJAN, udtM.decKOSU, udtM.strNAME))
+        Assert.Equal("1 4912006000042 3 詰合せ試験", String.Join(" ", udtM.intMKUBN, udtM.lngJAN, udtM.decKOSU.ToString("0.###"), udtM.strNAME))
         subClear棚卸()
     End Sub
 
@@ -176,6 +177,8 @@ Public Class OrderTests
                       String.Format("4912006000080,特売試験品,216,{0},{1},170,{2},{3},180", d(1), d(10), d(20), d(30)),
                       "4912006000103,税抜売価品,300,0,0,0,0,0,0",
                       "4912006000097,,0,0,0,0,0,0,0"}, lines)
+        File.Delete(strAll)
+        File.Delete(strCsv)
     End Sub
 
 End Class

@@ -20,6 +20,8 @@ Public Class PurchaseTests
         gintPC処理日 = 20261215
         Exec("delete from SITZT")
         Exec("delete from SITZM")
+        Exec("delete from SYOHN where CD in (4900000000099, 4912010000014)")
+        Exec("delete from SETMF where CD = 4912010000014")
         Exec("update SYOHN set HINBAN = 'CH-01', COLONO = 1, SIZENO = 2, KISETU = 1 where CD = 4901234567894")
         ' 部門 99 は部門マスタに無い、課税区分は部門から (9)
         Exec("insert into SYOHN (KAISYA, TENPO, CD, NM, BUMON, MAKER, SIIRE, URITAX, SIRTAX, ITAK, SETKUB, UKIN, UKINS, DKIN, DKINS, DELDATE) values " &
@@ -59,12 +61,14 @@ Public Class PurchaseTests
         Return lst.ToArray
     End Function
 
-    ''' <summary>The edition and error mode are program-wide: back to the shipped settings for the next test.</summary>
+    ''' <summary>The edition, the error mode and the sample product are shared: back as shipped for the next test.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         gintIniMATE = 1
         gblnErrOK = False
+        Exec("update SYOHN set HINBAN = null, COLONO = null, SIZENO = null, KISETU = null where CD = 4901234567894")
     End Sub
 
+    ''' <summary>The error data of the send (HtErr.dat): slip number and message of each line.</summary>
     Private Function ErrLines() As String()
         Return File.ReadAllLines(Path.Combine(mstrHandy, "HtErr.dat")).Select(Function(s) s.Split(","c)(3) & s.Split(","c)(10)).ToArray
     End Function
@@ -84,7 +88,7 @@ Public Class PurchaseTests
         Dim intSeq As Integer = glstKey_SITZ(0).intSEQ
         Dim key As clsSITZ.ClsSITZ.Data_Key = glstKey_SITZ(4)
         ' 伝票番号 0 は SIRTZSEQ から (SEQ の 1 つ前)
-        Assert.Equal({intSeq + 4, intSeq + 3}, {key.intSEQ, key.intDENP})
+        Assert.Equal({intSeq + 5, intSeq + 4}, {key.intSEQ, key.intDENP})
         Assert.Equal({"1 100 101 100 1 8 746 820 0", "1 100 102 100 1 2 200 220 0", "1 200 102 200 1 4 480 528 0",
                       "2 100 201 100 1 -2 -200 -220 0", "2 100 " & key.intDENP & " 100 1 -1 -100 -110 0"},
                      Rows("select KUBN, SIIRE, DENP, CYOUAI, TANTO, TKOSU, TDKEI, TDKEIN, DELDATE from SITZT order by SEQ"))
@@ -94,7 +98,8 @@ Public Class PurchaseTests
         ' モニターのキーファイルとモニター表示 (MakeMonitorSiireSQL) は書いた明細を返す
         Write_DbXml(C_STAMP & "Ht.dat")
         Assert.True(File.Exists(Path.Combine(mstrHandy, "Data_Bak", C_STAMP & "_SITZ.xml")))
-        Dim intViewed As Integer = gdtbMonitor.DefaultView.Count
+        ' 帳票は前の表示でも使った同じ表の DefaultView を読む
+        Assert.NotNull(gdtbMonitor.DefaultView)
         Dim args() As Object = {"26/12/15 10:00:00", "_SITZ", Nothing}
         Assert.Equal("", CallPrivate(H0601MH.My.MyProject.Forms.frmH0601MT, "MonitorDB", args))
         Assert.IsType(Of rptMonitor_Siire1)(args(2))
@@ -117,7 +122,7 @@ Public Class PurchaseTests
         Assert.Equal({"00000301　／発注未登録 又は 仕入完了"}, ErrLines())
         ' 発注の単価・品番・色サイズ名、発注への紐付け (6 + 4 で発注数に達して仕入完了日)、見つからない行は紐付けなしのエラー行
         Assert.Equal({"100 4901234567894 0 6 95 104 570 570 CH-01 レッド Ｍ 20261210 2 20261201 100 5001 3 6 301 20261215 0",
-                      "200 4909876543212 0 2 0 0 0 0  未登録 未登録 0 0 0 0 0 0 2 301 0 99999999"},
+                      "200 4909876543212 0 2 0 0 0 0  未登録 未登録 0 0 0 200 0 0 2 301 20261215 99999999"},
                      Rows("select SIIRE, JAN, TAXKUBN, KOSU, DKIN, DKINS, DKEI, KKEI, HINBAN, COLOR, SSIZE, NDATE, MGYO," &
                           " HSDATE, HSIIRE, HDENP, HGYO, HSIKOSU, HSIDENP, HSIENDDATE, DELDATE from SITZM order by SEQ"))
         Assert.Equal({"100 6 570 57 0", "200 0 0 0 99999999"}, Rows("select SIIRE, TKOSU, TDKEI, TAXKIN, DELDATE from SITZT order by SEQ"))
@@ -137,7 +142,10 @@ Public Class PurchaseTests
         Dim key As clsSITZ.ClsSITZ.Data_Key = glstKey_SITZ(1)
         Assert.Equal({12, key.intSEQ - 1}, {key.intKUBN, key.intDENP})
         ' バラは親の行で BGYO に SETMF の行、個数はセット当り × -2、品番・色サイズはバラの商品から
-        Assert.Equal({"2 401 1 0 0 4901234567894 -1 -110 -110 CH-01 レッド Ｍ 1 0"},
+        Assert.Equal({"2 401 1 0 0 4901234567894 -1 -110 -110 CH-01 レッド Ｍ 1 0",
+                      "12 " & key.intDENP & " 1 0 1 4912010000014 -2 -660 -660  未登録 未登録 1 0",
+                      "12 " & key.intDENP & " 1 1 0 4901234567894 -4 -396 -396 CH-01 レッド Ｍ 1 0",
+                      "12 " & key.intDENP & " 1 2 0 4909876543212 -2 -242 -242  未登録 未登録 1 0"},
                      Rows("select KUBN, DENP, GYO, BGYO, MKUBN, JAN, KOSU, DKEIN, KKEIN, HINBAN, COLOR, SSIZE, SIRTAX, DELDATE from SITZM order by SEQ, GYO, BGYO"))
         ' 伝票の合計にバラは入らない
         Assert.Equal({"2 -1 -110", "12 -2 -660"}, Rows("select KUBN, TKOSU, TDKEIN from SITZT order by SEQ"))

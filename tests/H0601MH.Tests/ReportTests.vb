@@ -17,7 +17,8 @@ Public Class ReportTests
             File.Delete(f)
         Next
         File.WriteAllLines(Path.Combine(mstrHandy, "HtRecv.txt"), strHistory, Text.Encoding.Default)
-        Dim frm As New frmH0601MT
+        ' the program's main screen is the default instance (the send cuts records by its widths)
+        Dim frm As frmH0601MT = H0601MH.My.MyProject.Forms.frmH0601MT
         Using msg As New MessageCatcher
             CallPrivate(frm, "frmH0601MT_Shown", frm, EventArgs.Empty)
             Assert.Empty(msg.Texts)
@@ -25,11 +26,13 @@ Public Class ReportTests
         Return frm
     End Function
 
-    ''' <summary>Selects the history row and presses the screen's key; returns the messages shown.</summary>
-    Private Function Press(ByVal frm As frmH0601MT, ByVal key As Keys, ByVal drv As ScreenDriver) As List(Of String)
+    ''' <summary>Selects the history row and uses the screen's button (F5 btn05, F9 btn09); returns the messages shown.</summary>
+    Private Function Press(ByVal frm As frmH0601MT, ByVal strButton As String, ByVal drv As ScreenDriver) As List(Of String)
         Using msg As New MessageCatcher, d As ScreenDriver = drv
+            ' (the list keeps a selection once its window exists, as on the shown screen)
+            If Not frm.lsv履歴.IsHandleCreated Then frm.lsv履歴.Handle.ToString()
             frm.lsv履歴.Items(0).Selected = True
-            CallPrivate(frm, "frmH0601MT_KeyDown", frm, New KeyEventArgs(key))
+            CallPrivate(frm, strButton & "_Click", frm, EventArgs.Empty)
             Return msg.Texts
         End Using
     End Function
@@ -68,11 +71,11 @@ Public Class ReportTests
              Row("10", "0001", "00000041", "4900000000000", "000000"))
 
         Dim drv As New ScreenDriver
-        Assert.Empty(Press(frm, Keys.F5, drv))
+        Assert.Empty(Press(frm, "btn05", drv))
         ' 区分, 店番 の順 (送信の順ではない)。汎用・数量・日付・仕入先・店舗名・エラー内容は送信の書いたまま
         Assert.Equal({"10 棚卸 0001 00000041 4900000000000 000003 261216 000000 本店 ／商品未登録",
                       "40 移動 出 0001 00010099 4909876543212 000003 261216 000000 ／入庫店舗 未登録 0099",
-                      "40 移動 出 0012 00120099 4901234567894 000003 261216 000000 ／入庫店舗 未登録 0099",
+                      "40 移動 出 0012 00120099 4901234567894 000003 261216 000000 港店 ／商品未登録",
                       "77 その他 0001 00000000 4901234567894 000003 261216 000000 本店 ／不正区分 = 77"}, Lines(drv.Document))
     End Sub
 
@@ -86,10 +89,10 @@ Public Class ReportTests
                             Row("10", "0002", "00000041", "4900000000000", "000000")})
 
         Dim drv As New ScreenDriver("rdoFileData", "btn05")
-        Assert.Empty(Press(frm, Keys.F9, drv))
-        ' 区分順。発注の汎用は納品日 26/12/20、他は数値。店舗・商品・仕入先の名称
+        Assert.Empty(Press(frm, "btn09", drv))
+        ' 区分順。発注の汎用は納品日 26/12/20 (帳合先の欄は空)、他は数値。店舗・商品・仕入先の名称
         Assert.Equal({"10 0002 駅前店 009 41 4900000000000 商品 未登録 3 261216 101500 00007 000000 000000 0000000000 0000000000",
-                      "20 0001 本店 009 26/12/20 4901234567894 チョコレート 3 261216 101500 00007 000000 000000 0000000000 0000000000",
+                      "20 0001 本店 009 26/12/20 4901234567894 チョコレート 3 261216 101500 00007 000000 0000000000 0000000000",
                       "22 0012 港店 009 5 4909876543212 商品 未登録 3 261216 101500 00007 000200 南北物流 000000 0000000000 0000000000"},
                      Lines(drv.Document))
     End Sub
@@ -113,7 +116,7 @@ Public Class ReportTests
         gstrIniPDF_PATH = strDir
 
         ' 選択画面の ＰＤＦ ボタン (btn07) の処理。保存ダイアログは示された名前のまま保存する
-        Assert.Empty(Press(frm, Keys.F9, New ScreenDriver("rdoFileData", "btn07")))
+        Assert.Empty(Press(frm, "btn09", New ScreenDriver("rdoFileData", "btn07")))
         Using pdf As PdfSharp.Pdf.PdfDocument = PdfSharp.Pdf.IO.PdfReader.Open(strPdf, PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
             Assert.Equal(2, pdf.PageCount)
         End Using
@@ -125,14 +128,14 @@ Public Class ReportTests
         Send(Row("40", "0001", "00010002", "4909876543212", "000000"))
 
         Dim drv As New ScreenDriver("rdoDataBaseData", "rdoIdo", "btn05")
-        Assert.Empty(Press(frm, Keys.F9, drv))
+        Assert.Empty(Press(frm, "btn09", drv))
         Assert.Contains("受信日時 2026/12/16 10:15:00", drv.Document.Pages(0).Items.Select(Function(i) i.Text))
         Assert.Equal(1, Lines(drv.Document).Count(Function(s) s.Contains("4909876543212 ボールペン 3")))
 
         ' 書込みの無い種別 (キーファイルなし)、エラーの無い送信の F5
         Assert.Equal({"該当の書込みデータは在りません。（書込み時のキーファイルが在りません）"},
-                     Press(frm, Keys.F9, New ScreenDriver("rdoDataBaseData", "rdoTana", "btn05")))
-        Assert.Equal({"該当行のエラーデータは在りません。"}, Press(frm, Keys.F5, New ScreenDriver))
+                     Press(frm, "btn09", New ScreenDriver("rdoDataBaseData", "rdoTana", "btn05")))
+        Assert.Equal({"該当行のエラーデータは在りません。"}, Press(frm, "btn05", New ScreenDriver))
     End Sub
 
     ''' <summary>

@@ -45,13 +45,13 @@ Public Class SerialReceiveTests
 
     <Fact>
     Public Sub YRecv_StopsWithStatusWhenSenderCancels()
-        Dim strFile As String = MakeHtDat(8000)
+        Dim strFile As String = MakeHtDat(20000)
         Using prc As Process = StartHandheld(strFile)
             OpenPort()
             ' the handheld gives up once the file has begun (sz sends CAN CAN when it is stopped)
             Dim thd As New Threading.Thread(Sub()
                                                 Dim dtmEnd As Date = Now.AddSeconds(60)
-                                                While Not File.Exists(mstrHandy & "/Ht.dat") AndAlso Now < dtmEnd
+                                                While Not (File.Exists(mstrHandy & "/Ht.dat") AndAlso New FileInfo(mstrHandy & "/Ht.dat").Length > 50000) AndAlso Now < dtmEnd
                                                     Threading.Thread.Sleep(100)
                                                 End While
                                                 Process.Start("kill", "-TERM " & prc.Id).WaitForExit()
