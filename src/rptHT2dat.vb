@@ -42,8 +42,8 @@ Public Class rptHT2dat
         Call subColumn("担当", "TANTO", 0.4!)
         Call subColumn("仕入先", "SIIRE", 0.45!)
         Call subColumn("仕入先名", "SIIRE_NM", 0.9!)
-        Call subColumn("原価", "GENKA", 0.55!, TextAlignment.Right)
-        Call subColumn("売価", "BAIKA", 0.55!, TextAlignment.Right)
+        Call subColumn("原価", "GENKA", 0.65!, TextAlignment.Right)
+        Call subColumn("売価", "BAIKA", 0.65!, TextAlignment.Right)
     End Sub
 
     '見出しと明細の列を左から順に置く (位置・幅はインチ)

@@ -33,7 +33,7 @@ Public Class rptHTdat
         Call subColumn("号機", "HT_NUM", 0.3!)
         Call subColumn("汎用", "HANYOU", 0.7!)
         Call subColumn("ＪＡＮ", "JAN", 0.85!)
-        Call subColumn("商品名", "JAN_NM", 1.65!)
+        Call subColumn("商品名", "JAN_NM", 1.45!)
         Call subColumn("数量", "KOSU", 0.55!, TextAlignment.Right, "#,##0.##")
         Call subColumn("日付", "YYMMDD", 0.45!)
         Call subColumn("時刻", "HHMMSS", 0.45!)
@@ -41,8 +41,8 @@ Public Class rptHTdat
         Call subColumn("仕入先", "SIIRE", 0.45!)
         Call subColumn("仕入先名", "SIIRE_NM", 0.9!)
         Call subColumn("帳合先", "CYOUAI", 0.85!)
-        Call subColumn("原価", "GENKA", 0.55!, TextAlignment.Right)
-        Call subColumn("売価", "BAIKA", 0.55!, TextAlignment.Right)
+        Call subColumn("原価", "GENKA", 0.65!, TextAlignment.Right)
+        Call subColumn("売価", "BAIKA", 0.65!, TextAlignment.Right)
     End Sub
 
     '見出しと明細の列を左から順に置く (位置・幅はインチ)

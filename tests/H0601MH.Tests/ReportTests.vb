@@ -43,9 +43,9 @@ Public Class ReportTests
             Function(g) String.Join(" ", g.OrderBy(Function(i) i.Left).Select(Function(i) i.Text.Trim).Where(Function(s) s <> "")))).ToArray
     End Function
 
-    ''' <summary>One handheld row of the 99-column layout, handheld 009.</summary>
+    ''' <summary>One handheld row of the 99-column layout, handheld 012.</summary>
     Private Function Row(ByVal strKBN As String, ByVal strTenpo As String, ByVal strHanyo As String, ByVal strJan As String, ByVal strSiire As String) As String
-        Return strKBN & strTenpo & "009" & strHanyo & strJan & "000003" & "261216" & "101500" & "00007" &
+        Return strKBN & strTenpo & "012" & strHanyo & strJan & "000003" & "261216" & "101500" & "00007" &
                strSiire & "000000" & "0000000000" & "0000000000" & Space(14)
     End Function
 
@@ -91,9 +91,9 @@ Public Class ReportTests
         Dim drv As New ScreenDriver("rdoFileData", "btn05")
         Assert.Empty(Press(frm, "btn09", drv))
         ' 区分順。発注の汎用は納品日 26/12/20 (帳合先の欄は空)、他は数値。店舗・商品・仕入先の名称
-        Assert.Equal({"10 0002 駅前店 009 41 4900000000000 商品 未登録 3 261216 101500 00007 000000 000000 0000000000 0000000000",
-                      "20 0001 本店 009 26/12/20 4901234567894 チョコレート 3 261216 101500 00007 000000 0000000000 0000000000",
-                      "22 0012 港店 009 5 4909876543212 商品 未登録 3 261216 101500 00007 000200 南北物流 000000 0000000000 0000000000"},
+        Assert.Equal({"10 0002 駅前店 012 41 4900000000000 商品 未登録 3 261216 101500 00007 000000 000000 0000000000 0000000000",
+                      "20 0001 本店 012 26/12/20 4901234567894 チョコレート 3 261216 101500 00007 000000 0000000000 0000000000",
+                      "22 0012 港店 012 5 4909876543212 商品 未登録 3 261216 101500 00007 000200 南北物流 000000 0000000000 0000000000"},
                      Lines(drv.Document))
     End Sub
 
@@ -130,7 +130,8 @@ Public Class ReportTests
         Dim drv As New ScreenDriver("rdoDataBaseData", "rdoIdo", "btn05")
         Assert.Empty(Press(frm, "btn09", drv))
         Assert.Contains("受信日時 2026/12/16 10:15:00", drv.Document.Pages(0).Items.Select(Function(i) i.Text))
-        Assert.Equal(1, Lines(drv.Document).Count(Function(s) s.Contains("4909876543212 ボールペン 3")))
+        ' 書込んだ移動伝票の行 (店、相手店、部門、伝票日付、伝票、行、商品、数量、単価、金額、処理日)
+        Assert.Equal({"1 2 20 20 20261216 0 1 4909876543212 ボールペン 3 120 200 360 600 20261216"}, Lines(drv.Document))
 
         ' 書込みの無い種別 (キーファイルなし)、エラーの無い送信の F5
         Assert.Equal({"該当の書込みデータは在りません。（書込み時のキーファイルが在りません）"},

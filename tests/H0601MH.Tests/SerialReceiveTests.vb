@@ -48,13 +48,15 @@ Public Class SerialReceiveTests
         Dim strFile As String = MakeHtDat(20000)
         Using prc As Process = StartHandheld(strFile)
             OpenPort()
-            ' the handheld gives up once the file has begun (sz sends CAN CAN when it is stopped)
+            ' the handheld stops mid-file and, once the program waits for the next block, cancels (CAN CAN)
             Dim thd As New Threading.Thread(Sub()
                                                 Dim dtmEnd As Date = Now.AddSeconds(60)
                                                 While Not (File.Exists(mstrHandy & "/Ht.dat") AndAlso New FileInfo(mstrHandy & "/Ht.dat").Length > 50000) AndAlso Now < dtmEnd
                                                     Threading.Thread.Sleep(100)
                                                 End While
-                                                Process.Start("kill", "-TERM " & prc.Id).WaitForExit()
+                                                Process.Start("kill", "-KILL " & prc.Id).WaitForExit()
+                                                Threading.Thread.Sleep(gintLineTimeout + 1500)
+                                                Process.Start("bash", "-c ""printf '\030\030' > '" & Application.StartupPath & "/COM1.handheld'""").WaitForExit()
                                             End Sub)
             thd.Start()
             Try
