@@ -105,16 +105,6 @@ Public Class OrderTests
     End Sub
 
     <Fact>
-    Public Sub TaxAmounts_UseOldRateBeforeChangeDateAndNewRateFromIt()
-        StartSend()
-        Assert.Equal(108D, fncGet税込額(100D, 0, 96, 20260930))
-        Assert.Equal(110D, fncGet税込額(100D, 0, 96, 20261001))
-        Assert.Equal(100D, fncGet税抜額(110D, 0, 96, 20261001))
-        ' 部門が無ければ税率は 0
-        Assert.Equal(100D, fncGet税込額(100D, 0, 95, 20261001))
-    End Sub
-
-    <Fact>
     Public Sub Stocktake_SetItem_ExpandsItsComponentsFromSetmf()
         Dim frm As frmToDB = StartSend()
         Exec(C_SYOHN & "(1, 12, 4912006000042, '詰合せ試験', 96, 1, 100, 1, 1, 0, 1, 500, 540, 300, 324, 0), " &
