@@ -287,11 +287,12 @@ Module mod売変31
             .gPara基本(1).lngFrom = CLng(Today.ToString("yyyyMMdd"))
             .gPara基本(1).lngTo = CLng(Today.ToString("yyyyMMdd"))
             .gPara基本(1).blnWhereFlag = False
-            .gPara基本(3).blnWhereFlag = False
+            .gPara基本(3).blnWhereFlag = gintSyohnTenpoLock <> 1
             .gPara基本(3).lngFrom = udtSYOHN.mintTENPO
             .gPara基本(3).lngTo = udtSYOHN.mintTENPO
-            ' Only the product code filter is switched on. The date and store values are set
-            ' with their where flags off.
+            ' The product code and store filters are switched on, the store one not under
+            ' gintSyohnTenpoLock = 1, where one product row serves every store. The date values
+            ' are set with their where flag off.
             .gPara基本(10).blnWhereFlag = True
             .gPara基本(10).lngFrom = udtSYOHN.mlngCD
             .gPara基本(10).lngTo = udtSYOHN.mlngCD

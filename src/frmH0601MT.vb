@@ -477,6 +477,10 @@ Public Class frmH0601MT
         Dim freenum2 As Integer = FreeFile()
         FileOpen(freenum2, FileName_D, OpenMode.Append)
 
+        ' Ht.dat rows are also kept in HtALL.dat, which the class-93 CSV (btn04_2) is made from.
+        Dim freenum3 As Integer = FreeFile()
+        If blnHT Then FileOpen(freenum3, gstrAPL_PATH & C_DIR_HANDY & "\" & C_FILE_HTALL, OpenMode.Append)
+
         Dim strRow As String
         Dim kubun As String
 
@@ -487,6 +491,7 @@ Public Class frmH0601MT
                 ' same "A" when it reads a raw H backup, so both reach subToArrayHtFormat in one
                 ' shape.
                 PrintLine(freenum2, "A" & strRow)       'HT.datは行頭に"A"を付して書き出す
+                PrintLine(freenum3, "A" & strRow)
             Else
                 PrintLine(freenum2, strRow)
             End If
@@ -537,6 +542,7 @@ Public Class frmH0601MT
         'ファイルを閉じます。
         FileClose(freenum1)
         FileClose(freenum2)
+        If blnHT Then FileClose(freenum3)
     End Sub
 
     Private Sub DisplayFileInfo()
@@ -735,6 +741,7 @@ Public Class frmH0601MT
 
         '設定画面での「中止」操作の場合は btn03クリックイベント
         If btn04.Visible = True Then
+            btn02.Visible = True
             btn03.Visible = True
             btn05.Visible = True
             btn07.Visible = True
@@ -1736,7 +1743,7 @@ SkipSub:
                     If strKubun = "21" Or strKubun = "22" Or _
                         strKubun = "50" Or strKubun = "23" Then
                         '仕入先マスター読込み
-                        strSIIRE = ""
+                        If String.IsNullOrWhiteSpace(strArray(9)) Then strSIIRE = ""
                         If (Not String.IsNullOrWhiteSpace(strArray(9))) And strSCode <> strArray(9) Then
                             With gobjSIIRE
                                 .mintKAISYA = gintIni会社
@@ -1750,7 +1757,7 @@ SkipSub:
 
                     objRow("SIIRE_NM") = strSIIRE
                     strSTEN = strArray(1)
-                    strSCode = strArray(9)
+                    strSCode = If(strSIIRE = "", "", strArray(9))
 
                     '20170109 RevNO 5353 不正な仕入価格のデータが混在する場合の改良
                     If Not gblnUsePriceIn And gintDataKeta >= 86 AndAlso (0 < CDec(strArray(11)) Or 0 < CInt(strArray(12))) Then

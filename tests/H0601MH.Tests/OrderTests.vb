@@ -153,11 +153,20 @@ Public Class OrderTests
         Exec(String.Format("insert into TOKBI (KAISYA, TENPO, JAN, STRDATE, ENDDATE, UKIN) values (1, 1, 4912006000080, {0}, {1}, 150), " &
                            "(1, 1, 4912006000080, {2}, {3}, 180), (1, 1, 4912006000080, {4}, {5}, 170), (1, 1, 4912006000080, {6}, {7}, 160)",
                            d(-10), intToday, d(20), d(30), d(1), d(10), d(31), d(40)))
-        Dim strAll As String = Path.Combine(gstrAPL_PATH, "Handy", "HtALL93.dat")
+        ' 受信 (AppendFile) が受信済ファイルと同じ行を Handy\HtALL.dat にも足し、F4 (btn04_2) はそこから作る
+        Dim strAll As String = Path.Combine(gstrAPL_PATH, "Handy", "HtALL.dat")
+        Dim strHt As String = Path.Combine(gstrAPL_PATH, "Handy", "Ht.dat")
+        Dim strPending As String = Path.Combine(gstrAPL_PATH, "Handy", "260105093000Ht.dat")
         Dim strCsv As String = Path.Combine(gstrAPL_PATH, "Handy", "区分93.csv")
-        File.WriteAllLines(strAll, {"A" & Row("93", 1, 4912006000080L, 1), "A" & Row("10", 1, 4912006000103L, 1),
-                                    "A" & Row("93", 1, 4912006000103L, 1), "A" & Row("93", 1, 4912006000097L, 1)})
-        If File.Exists(strCsv) Then File.Delete(strCsv)
+        File.WriteAllLines(strHt, {Row("93", 1, 4912006000080L, 1), Row("10", 1, 4912006000103L, 1),
+                                   Row("93", 1, 4912006000103L, 1), Row("93", 1, 4912006000097L, 1)})
+        For Each f As String In {strAll, strPending, strCsv}
+            If File.Exists(f) Then File.Delete(f)
+        Next
+        Using frm As New frmH0601MT
+            SetPrivate(frm, "mintCnt", New Integer(10) {})
+            frm.AppendFile(strHt, strPending)
+        End Using
 
         Assert.True(New clsKubn93CsvFile(strAll).MakeFile(strCsv))
 
@@ -167,8 +176,9 @@ Public Class OrderTests
                       String.Format("4912006000080,特売試験品,216,{0},{1},170,{2},{3},180", d(1), d(10), d(20), d(30)),
                       "4912006000103,税抜売価品,300,0,0,0,0,0,0",
                       "4912006000097,,0,0,0,0,0,0,0"}, lines)
-        File.Delete(strAll)
-        File.Delete(strCsv)
+        For Each f As String In {strAll, strHt, strPending, strCsv}
+            File.Delete(f)
+        Next
     End Sub
 
 End Class

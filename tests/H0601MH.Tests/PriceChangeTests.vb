@@ -64,16 +64,21 @@ Public Class PriceChangeTests
         Exec("insert into URTZM (KAISYA, S_DATE, TENPO, REGNO, KUBN, DDATE, DENP, GYO, BGYO, JAN, KOSU, DELDATE) values " &
              "(1, 20240114, 1, 1, 0, 20240114, 1, 1, 0, 4911111000024, 7, 0), (1, 20240121, 2, 1, 0, 20240121, 1, 1, 0, 4911111000024, 1, 0)")
 
-        ' 店 1: 10 + 6 - 2 + 4 - 3 - 1 + 2 - 7 = 9, 店 2: 5 + 3 - 1 = 7 (Get_ZKOSU は店で絞らない)
-        Assert.Equal(16D, ZKOSU(4911111000024))
+        ' 店 1: 10 + 6 - 2 + 4 - 3 - 1 + 2 - 7 = 9, 店 2: 5 + 3 - 1 = 7 (Get_ZKOSU は商品の店で絞る)
+        Assert.Equal(9D, ZKOSU(4911111000024))
         Assert.Equal(0D, ZKOSU(4911111000031))
+        ' 商品店舗ロックでは店 0 の 1 行が全店を表すので、全店の合計
+        gintSyohnTenpoLock = 1
+        Assert.Equal(16D, ZKOSU(4911111000024))
+        gintSyohnTenpoLock = 0
     End Sub
 
     <Fact>
     Public Sub Send31_OrdinaryCode_RepricesInPlaceForStockOnHand()
         Dim frm As frmToDB = StartSend(5)
         Exec(String.Format(C_SEED, 4911111000017L, 1, 100, 1000))
-        Exec("insert into TNATZ (KAISYA, TENPO, HTNO, SEQ, GYO, BGYO, SDATE, JAN, KOSU, DELDATE, TNAERR) values (1, 1, 1, 9002, 1, 0, 20240110, 4911111000017, 8, 0, 0)")
+        ' 店 2 の在庫 7 は店 1 の商品に数えない
+        Exec("insert into TNATZ (KAISYA, TENPO, HTNO, SEQ, GYO, BGYO, SDATE, JAN, KOSU, DELDATE, TNAERR) values (1, 1, 1, 9002, 1, 0, 20240110, 4911111000017, 8, 0, 0), (1, 2, 1, 9002, 2, 0, 20240110, 4911111000017, 7, 0, 0)")
 
         Assert.Equal(1, Send(frm, "31", 4911111000017L, 800, 3))
 

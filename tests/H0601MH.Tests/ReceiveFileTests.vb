@@ -6,6 +6,7 @@ Public Class ReceiveFileTests
 
     <Fact>
     Public Sub AppendFile_CountsEachKindAndMarksHtRows()
+        StartProgram()   ' the Handy folder, where the Ht rows are also kept in HtALL.dat
         Dim strDir As String = Path.Combine(Path.GetTempPath, "h0601mh_append")
         Directory.CreateDirectory(strDir)
         Dim strHt As String = Path.Combine(strDir, "Ht.dat")
@@ -33,6 +34,8 @@ Public Class ReceiveFileTests
             Assert.Equal({"600005X", "610005Y"}, File.ReadAllLines(strUriDest))
             Assert.Equal(1, DirectCast(GetPrivate(frm, "mintCnt"), Integer())(7))
         End Using
+        ' these short rows are no class-93 file for the main screen that later tests open
+        File.Delete(Path.Combine(gstrAPL_PATH, "Handy", "HtALL.dat"))
     End Sub
 
     <Fact>
