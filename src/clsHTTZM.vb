@@ -92,6 +92,11 @@ Public Class clsHTTZM
             End If
         End If
 
+        If drdTemp IsNot Nothing Then
+            drdTemp.Close()
+            drdTemp.Dispose()
+        End If
+
         Return intCNT
 
 
@@ -317,6 +322,7 @@ Public Class clsHTTZM
 
         ' With no transaction passed, the update runs outside any transaction.
         intRtn = Write(strSQL.ToString, oraTransaction)
+        Return intRtn
 
     End Function
 

@@ -62,8 +62,8 @@ Public Class clsKubn93CsvData
         _t2enddate = 0
         _t2ukin = 0
 
-        ' Loads at construction. If the query fails or finds no product, the fields keep the
-        ' defaults above, so ToString still gives a row of empty name and zeros.
+        ' Loads at construction. If the query finds no product, the fields keep the defaults
+        ' above, so ToString still gives a row of empty name and zeros. A failed query throws.
         LoadFromDb()
 
     End Sub
@@ -163,7 +163,7 @@ Public Class clsKubn93CsvData
     End Function
 
     ''' <summary>
-    ''' On failure the SQL is logged, False is returned, and drdMate stays Nothing.
+    ''' On failure the SQL is logged and the exception is thrown on to the caller.
     ''' </summary>
     Private Function Read(strSQL As String, ByRef drdMate As Oracle.DataAccess.Client.OracleDataReader) As Boolean
 
@@ -191,6 +191,8 @@ Public Class clsKubn93CsvData
 
                 blnRet = False
 
+                Throw
+
             End Try
 
 
@@ -206,7 +208,10 @@ Public Class clsKubn93CsvData
     ''' </summary>
     Public Overrides Function ToString() As String
         Dim strFormat As String = "{0},{1},{2},{3},{4},{5},{6},{7},{8}"
-        Return String.Format(strFormat, _jan, _name, _ukin, _t1strdate, _t1enddate, _t1ukin, _t2strdate, _t2enddate, _t2ukin)
+        Dim strName As String = _name
+        ' A name holding a comma or a double quote is quoted, its quotes doubled.
+        If strName.IndexOfAny({","c, """"c}) >= 0 Then strName = """" & strName.Replace("""", """""") & """"
+        Return String.Format(strFormat, _jan, strName, _ukin, _t1strdate, _t1enddate, _t1ukin, _t2strdate, _t2enddate, _t2ukin)
 
     End Function
 

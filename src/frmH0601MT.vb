@@ -75,6 +75,7 @@ Public Class frmH0601MT
             strMsg = "マスター情報の取得に失敗しました。 終了します。"
             MessageBox.Show(strMsg, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Me.Close()
+            Exit Sub
         End If
 
         ' The check table is built before any receive can start.
@@ -87,6 +88,7 @@ Public Class frmH0601MT
             strMsg = "設定ファイル Handy_B.xmlが無いか、又は 設定内容が不正です。"
             MessageBox.Show(strMsg, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Me.Close()
+            Exit Sub
         End If
 
         gblnFTP = False

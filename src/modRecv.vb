@@ -235,7 +235,7 @@ GetNext:
         Do While retry <= 10                              '規定回数のエラーまで
 
             ' 'C' is sent until the first data block arrives. After that it sends ACK after each
-            ' good block, and NAK after a timeout once data has come in.
+            ' good block, and NAK after a bad block or a timeout once data has come in.
             SendLine(c)
             retblk = getblock(maxtime)
 
@@ -250,9 +250,12 @@ GetNext:
                         RcvMain = 0
                     End If
                     Exit Function
-                ' VB Select does not fall through. A bad block leaves retry and the reply
-                ' unchanged; only timeouts count toward the limit.
+                ' VB Select does not fall through. A bad block leaves retry unchanged; only
+                ' timeouts count toward the limit.
                 Case -1                                 'ブロック番号・CRCエラー
+                    If 0 < mintReceivedSize Then
+                        c = 21
+                    End If
                 Case -2                                 'タイムアウト
                     retry = retry + 1
                     If 0 < mintReceivedSize Then

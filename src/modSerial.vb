@@ -460,12 +460,11 @@ Module modSerial
 
     Public Sub DialModem()
 
-        ' Opens COM1 at 9600 on its own, separate from gobjSerialPort. The Using block closes the
-        ' port right after the command is written.
-        Using com1 As SerialPort = My.Computer.Ports.OpenSerialPort("COM1", 9600)
-            com1.DtrEnable = True
-            com1.Write("ATDT 555-0100" & vbCrLf)
-        End Using
+        ' Dials on the port that fncPortOpen holds open, so DTR stays on for the call.
+        With gobjSerialPort
+            .DtrEnable = True
+            .Write("ATDT 555-0100" & vbCrLf)
+        End With
 
     End Sub
 

@@ -168,7 +168,10 @@ Public Class OrderTests
             frm.AppendFile(strHt, strPending)
         End Using
 
-        Assert.True(New clsKubn93CsvFile(strAll).MakeFile(strCsv))
+        Dim objCsv As New clsKubn93CsvFile(strAll)
+        Assert.True(objCsv.MakeFile(strCsv))
+        ' 同じファイルへの 2 回目は置き換える (見出しは 1 行)
+        Assert.True(objCsv.MakeFile(strCsv))
 
         Dim lines = File.ReadAllLines(strCsv).Select(Function(s) String.Join(",", s.Split(","c).Select(
             Function(f) If(f <> "" AndAlso IsNumeric(f), CDec(f).ToString("0.###"), f)))).ToArray
@@ -176,6 +179,10 @@ Public Class OrderTests
                       String.Format("4912006000080,特売試験品,216,{0},{1},170,{2},{3},180", d(1), d(10), d(20), d(30)),
                       "4912006000103,税抜売価品,300,0,0,0,0,0,0",
                       "4912006000097,,0,0,0,0,0,0,0"}, lines)
+        ' 商品の読込が失敗すれば空の行を書かずに失敗を返す
+        gobjCommDB.mcnnMate.Close()
+        Assert.False(objCsv.MakeFile(strCsv))
+        Assert.StartsWith("ＣＳＶファイルの作成に失敗しました。", objCsv.ErrMessage)
         For Each f As String In {strAll, strHt, strPending, strCsv}
             File.Delete(f)
         Next

@@ -67,4 +67,52 @@ Public Class SerialReceiveTests
             thd.Join()
         End Using
     End Sub
+
+    <Fact>
+    Public Sub YRecv_NaksABadBlockAfterAGoodOneAndTakesItAgain()
+        ' 手作りの送信側: ブロック 2 を CRC を壊して送り、NAK (21) なら送り直す
+        Dim bytData() As Byte = Enumerable.Range(0, 256).Select(Function(i) CByte(97 + i Mod 26)).ToArray
+        Dim lstReply As New List(Of Integer)
+        OpenPort()
+        Process.Start("bash", "-c ""timeout 0.3 cat '" & Application.StartupPath & "/COM1.handheld' >/dev/null""").WaitForExit()
+        Dim thd As New Threading.Thread(
+            Sub()
+                Using fs As New FileStream(Application.StartupPath & "/COM1.handheld", FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, 1)
+                    Dim Send = Sub(intNo As Integer, bytBody() As Byte, blnBad As Boolean)
+                                   Dim ushCrc As UShort = 0
+                                   For Each b As Byte In bytBody.Concat(New Byte() {0, 0})
+                                       ushCrc = UpdCRC16(b, ushCrc)
+                                   Next
+                                   If blnBad Then ushCrc = ushCrc Xor 1US
+                                   Dim bytBlock() As Byte = New Byte() {1, CByte(intNo), CByte(255 - intNo)}.Concat(bytBody).Concat(New Byte() {CByte(ushCrc >> 8), CByte(ushCrc And 255)}).ToArray
+                                   fs.Write(bytBlock, 0, bytBlock.Length)
+                                   fs.Flush()
+                                   lstReply.Add(fs.ReadByte())
+                               End Sub
+                    While fs.ReadByte() <> &H43
+                    End While
+                    Dim bytInfo(127) As Byte
+                    Text.Encoding.ASCII.GetBytes("Ht.dat" & vbNullChar & "256 ").CopyTo(bytInfo, 0)
+                    Send(0, bytInfo, False)
+                    fs.ReadByte()
+                    Send(1, bytData.Take(128).ToArray, False)
+                    Send(2, bytData.Skip(128).ToArray, True)
+                    If lstReply.Last = 21 Then Send(2, bytData.Skip(128).ToArray, False)
+                    fs.WriteByte(4)
+                    fs.Flush()
+                    lstReply.Add(fs.ReadByte())
+                    fs.ReadByte()
+                    Send(0, New Byte(127) {}, False)
+                End Using
+            End Sub) With {.IsBackground = True}
+        thd.Start()
+        Try
+            Assert.Equal(0, YRecv())
+        Finally
+            fncPortClose()
+        End Try
+        thd.Join(5000)
+        Assert.Equal({6, 6, 21, 6, 6, 6}, lstReply)
+        Assert.Equal(bytData, File.ReadAllBytes(mstrHandy & "/Ht.dat"))
+    End Sub
 End Class
