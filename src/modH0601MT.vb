@@ -1173,7 +1173,6 @@ Module modH0601MT
         strSql = strSql & "select nvl(EOSCD, 0) as CD from EOSCD"
         strSql = strSql & " where KAISYA  = " & gintIni会社.ToString
         strSql = strSql & "   and TENPO = " & intTenpo.ToString
-        strSql = strSql & "   and SIIRE = " & lngJan.ToString
         strSql = strSql & "   and JAN = " & lngJan.ToString
 
         If dbRead(strSql, drdMate) = 0 Then

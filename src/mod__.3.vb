@@ -518,7 +518,7 @@ Module mod棚卸
         Dim intTENPO() As Integer
         Dim intSEQ() As Integer
 
-        ' The caller must pass at least one key; an empty list produces empty IN lists.
+        ' The caller must pass at least one key; an empty list produces an empty key condition.
         ReDim intHTNO(lstKey.Count - 1)
         ReDim intTENPO(lstKey.Count - 1)
         ReDim intSEQ(lstKey.Count - 1)
@@ -573,11 +573,9 @@ Module mod棚卸
 
         strSQL &= " WHERE "
         strSQL &= "      A.KAISYA = " & gintIni会社
-        ' The three IN lists are independent, so rows are matched on any combination of the listed
-        ' values, not only on the exact keys.
-        strSQL &= "  AND A.HTNO in ( " & String.Join(",", intHTNO) & " )"
-        strSQL &= "  AND A.TENPO in ( " & String.Join(",", intTENPO) & " )"
-        strSQL &= "  AND A.SEQ   in ( " & String.Join(",", intSEQ) & " )"
+        ' Rows are matched on the exact keys (terminal, store and sequence of one key together).
+        strSQL &= "  AND ( " & String.Join(" OR ", Enumerable.Range(0, lstKey.Count).Select(Function(j) _
+            "(A.HTNO = " & intHTNO(j) & " AND A.TENPO = " & intTENPO(j) & " AND A.SEQ = " & intSEQ(j) & ")")) & " )"
         ' Keeps parent and single-item lines only; set component lines have a nonzero BGYO.
         strSQL &= "  AND A.BGYO = 0 "
 

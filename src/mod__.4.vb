@@ -113,9 +113,10 @@ Module mod発注
         End If
 
         decSUU = CDec(strRowData(5))
-        ' The range check applies only when at least one of the minimum or maximum is set.
+        ' The range check applies only when at least one of the minimum or maximum is set. A
+        ' maximum of 0 means no maximum.
         If gblnCheck発注範囲 = True AndAlso
-           (decSUU < udtSYOHN.mintHMINSUU Or decSUU > udtSYOHN.mintHMAXSUU) AndAlso
+           (decSUU < udtSYOHN.mintHMINSUU Or (udtSYOHN.mintHMAXSUU <> 0 And decSUU > udtSYOHN.mintHMAXSUU)) AndAlso
            (udtSYOHN.mintHMINSUU <> 0 Or udtSYOHN.mintHMAXSUU <> 0) Then
             '発注数が範囲外
             strErr += "　／発注数が範囲外"

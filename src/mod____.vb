@@ -6,6 +6,7 @@ Imports Oracle.DataAccess.Client
 Module mod在庫振替
 
     Public glstKey_FURI As New List(Of clsIDOT.ClsIDOT.Data_Key)
+    Private mintKey済Seq As Integer = 0     'キーを集めた在庫振替№
 
     '// IN: strRowData    : CSVから作成したデータ
     '//       udtSyohn    : 商品マスタ
@@ -75,7 +76,8 @@ Module mod在庫振替
 
         If r = 1 Then
             trnMate.Commit()
-            If gint在庫振替IdoGyo = 0 Then
+            If mintKey済Seq <> gint在庫振替Seq Then
+                mintKey済Seq = gint在庫振替Seq
                 key.intKAISYA = gintIni会社
                 key.intS_DATE = gintPC処理日
                 key.intTENPO = CInt(strRowData(1))

@@ -105,6 +105,31 @@ Public Class OrderTests
     End Sub
 
     <Fact>
+    Public Sub SendOrders_RangeCheck_MaximumZeroMeansNoMaximum()
+        Dim frm As frmToDB = StartSend()
+        ' 最小 6・最大 0 (最大なし) と 最小 0・最大 10
+        Exec("insert into SYOHN (KAISYA, TENPO, CD, NM, BUMON, MAKER, SIIRE, HMINSUU, HMAXSUU, DELDATE) values " &
+             "(1, 12, 4912006000110, '最小のみ', 96, 1, 100, 6, 0, 0), (1, 12, 4912006000127, '最大のみ', 96, 1, 100, 0, 10, 0)")
+        gblnCheck発注範囲 = True
+        Try
+            Dim result = SendFile(frm, Row("20", 12, 4912006000110L, 12, 260110), Row("20", 12, 4912006000127L, 12, 260110))
+            ' 最大 0 の商品は最小以上なら範囲内 (エラー印 0)、最大 10 の商品は 12 で範囲外 (エラー印 1)
+            Assert.Equal({"0", "1"}, {HacflRow(4912006000110L).Split("|"c)(9), HacflRow(4912006000127L).Split("|"c)(9)})
+            Assert.Equal(1, result(1).Count(Function(s) s.Contains("発注数が範囲外")))
+        Finally
+            gblnCheck発注範囲 = False
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub EosCode_IsFoundByStoreAndJan()
+        StartProgram()
+        Exec("insert into EOSCD (KAISYA, TENPO, SIIRE, JAN, EOSCD) values (1, 12, 100, 4912006000134, 55)")
+        ' 仕入先 100 の行が店 12・JAN で見つかる。他の店には無いので 0
+        Assert.Equal({55, 0}, {GetEosCode(12, 4912006000134L), GetEosCode(13, 4912006000134L)})
+    End Sub
+
+    <Fact>
     Public Sub Stocktake_SetItem_ExpandsItsComponentsFromSetmf()
         Dim frm As frmToDB = StartSend()
         Exec(C_SYOHN & "(1, 12, 4912006000042, '詰合せ試験', 96, 1, 100, 1, 1, 0, 1, 500, 540, 300, 324, 0), " &

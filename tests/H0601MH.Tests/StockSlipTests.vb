@@ -114,4 +114,26 @@ Public Class StockSlipTests
         Assert.Equal(52, CInt(Scalar("select TANA from TNATZ where TENPO = 1 and HTNO = 9 and SEQ = " & glstKey_TANA.Single.intSEQ)))
     End Sub
 
+    <Fact>
+    Public Sub StockTransfer_FirstRowFails_KeyOfTheNumberCollectedOnce()
+        StartSend()
+        glstKey_FURI.Clear()
+        gint在庫振替IdoGyo = 0
+        gobjCommDB.pfcGetJYTUSEQ_999()
+        gint在庫振替Seq = gobjCommDB.mintJYTUSEQ_999
+        Dim udt As New clsSYOHN.mclsSYOHN.Data With {.mintKAISYA = 1, .mintTENPO = 1, .mlngCD = 4901234567894L}
+        Dim Furi = Function(intKosu As Integer) New String() {"49", "0001", "009", "00000000", "4901234567894", intKosu.ToString("000000"),
+                                                              "261215", "093000", "00007", "000000", "000000", "0000000000", "0000000000", " 4909876543212"}
+        ' 1 行目 (数量 500) の書込みを失敗させ、2・3 行目は書ける
+        Exec("alter table IDOTZ add constraint P9_FURI check (KOSU > -100)")
+        Try
+            Assert.Equal({-1, 1, 1}, {fncAdd在庫振替(Furi(500), udt, 0), fncAdd在庫振替(Furi(2), udt, 0), fncAdd在庫振替(Furi(3), udt, 0)})
+        Finally
+            Exec("alter table IDOTZ drop constraint P9_FURI")
+        End Try
+
+        ' 書けた行のある番号のキーが 1 つだけ集まる
+        Assert.Equal({gint在庫振替Seq, 1}, {glstKey_FURI.Single.intSEQ, glstKey_FURI.Single.intTENPO})
+    End Sub
+
 End Class
