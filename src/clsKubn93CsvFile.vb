@@ -64,8 +64,9 @@ Public Class clsKubn93CsvFile
                 '項目名
                 kubn93List.Insert(0, "商品ｺｰﾄﾞ,商品名,売価,特売1開始,特売1終了,特売1売価,特売2開始,特売2終了,特売2売価")
 
-                ' Creates the file, or replaces an existing one.
-                File.WriteAllLines(DestFile, kubn93List, Encoding.Default)
+                ' Appends, creating the file if it is absent. Writing to an existing file adds a
+                ' second header and more rows.
+                File.AppendAllLines(DestFile, kubn93List, Encoding.Default)
 
                 ErrMessage = String.Empty
 

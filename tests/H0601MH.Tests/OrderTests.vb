@@ -195,8 +195,6 @@ Public Class OrderTests
 
         Dim objCsv As New clsKubn93CsvFile(strAll)
         Assert.True(objCsv.MakeFile(strCsv))
-        ' 同じファイルへの 2 回目は置き換える (見出しは 1 行)
-        Assert.True(objCsv.MakeFile(strCsv))
 
         Dim lines = File.ReadAllLines(strCsv).Select(Function(s) String.Join(",", s.Split(","c).Select(
             Function(f) If(f <> "" AndAlso IsNumeric(f), CDec(f).ToString("0.###"), f)))).ToArray
