@@ -239,7 +239,7 @@ Module mod売上HT
             Dim strOutPath As String
             ' 取込み元と同諸元のファイル名
             strOutPath = gstrAPL_PATH & C_DIR_HANDY & "\Data_Bak\E" & strIN_DATA
-            My.Computer.FileSystem.CopyFile(strERR_DATA, strOutPath)
+            My.Computer.FileSystem.CopyFile(strERR_DATA, strOutPath, True)
         End If
 
     End Sub
@@ -436,8 +436,9 @@ Module mod売上HT
         Dim unidx As Integer = 0
 
         ' Moves 1 per item per pass, largest decURKEN first, since idx was sorted along with the
-        ' amounts. Example: items 500 and 300 with unit = 3 become 498 and 299.
-        While unit <> 0
+        ' amounts. Example: items 500 and 300 with unit = 3 become 498 and 299. With no taxed item
+        ' the gap is left as it is.
+        While unit <> 0 AndAlso Array.Exists(idx, Function(i) i >= 0)
 
             For cnt As Integer = idx.Length - 1 To 0 Step -1
                 If unit = 0 Then
@@ -558,7 +559,7 @@ Module mod売上HT
                 decNEBKSWTON = 0
                 decURKENTWT = 0
 
-                intHenkan_YN = 0
+                intHenkan_YN = -1
                 'バラの金額-丸めで消えた数
                 For intCntB As Integer = 0 To mlstBara.Count - 1
                     If wM.intLine = mlstBara(intCntB).intLine Then
@@ -580,18 +581,18 @@ Module mod売上HT
                         End If
                         mlstBara(intCntB) = wBara
 
-                        ' Picks the loose item with the largest decURKES after adjustment; on ties
-                        ' the first one found is kept.
-                        If decURKENTWT < wBara.decURKES Then
-                            decURKENTWT = wBara.decURKES
+                        ' Picks this master's loose item with the largest decURKES by size after
+                        ' adjustment (a return is negative); on ties the first one found is kept.
+                        If intHenkan_YN < 0 OrElse decURKENTWT < Math.Abs(wBara.decURKES) Then
+                            decURKENTWT = Math.Abs(wBara.decURKES)
                             intHenkan_YN = intCntB
                         End If
                     End If
                 Next
 
                 ' The rounding remainder for both amounts goes to that same loose item, so the
-                ' totals match the master exactly.
-                If decNEBKWTON <> decURKENTON Then
+                ' totals match the master exactly. A master without loose items gives none.
+                If intHenkan_YN >= 0 AndAlso decNEBKWTON <> decURKENTON Then
                     wBara = mlstBara(intHenkan_YN)
                     wBara.decNEBK = wBara.decNEBK + (decURKENTON - decNEBKWTON)
                     wBara.decURKEN = wBara.decURKEN - (decURKENTON - decNEBKWTON)
@@ -599,7 +600,7 @@ Module mod売上HT
                     mlstBara(intHenkan_YN) = wBara
                 End If
 
-                If decNEBKSWTON <> decURKESTON Then
+                If intHenkan_YN >= 0 AndAlso decNEBKSWTON <> decURKESTON Then
                     wBara = mlstBara(intHenkan_YN)
                     wBara.decNEBKS = wBara.decNEBKS + (decURKESTON - decNEBKSWTON)
                     wBara.decURKES = wBara.decURKES - (decURKESTON - decNEBKSWTON)

@@ -429,7 +429,7 @@ Module mod売上共通
 
         With gobjURTZ
             .mintTNMTNO = gintIni端末
-            .mlngTANTO = gobjURTZ.mudtT(lstT.Count - 1).lngTANTO
+            .mlngTANTO = gobjURTZ.mudtT(1).lngTANTO
             .mintKaisya = gintIni会社
             .mstrPGMID = gstrPGMID
             .mintM_udt_Max = UBound(gobjURTZ.mudtM)
@@ -679,10 +679,12 @@ Module mod売上共通
                     decKEIUR = CDec(dr.Item(1))
                 End If
             End With
-            dr.Close()
 
         Catch ex As Exception
             subPutLog("Get原価率 ■SqlRead Failure  SQL = " & strSQL & "  " & ex.Message)
+        Finally
+            If dr IsNot Nothing Then dr.Close()
+            ocmd.Dispose()
         End Try
 
         If decKEIUR <> 0 Then

@@ -1,5 +1,6 @@
 ' ハンディー売上 (Uri.dat) の本部送信: F7 送信の売上処理 Syori_UriageHT から clsURTZ で URTZT / URTZM へ
 Imports System.IO
+Imports System.Threading.Tasks
 Imports H0601MH
 Imports H0601MH.modH0601MT
 
@@ -129,6 +130,39 @@ Public Class SalesTests
         ' 明細は商品マスタの値なしで登録される
         Assert.Equal("4900000000017,0,1,100,110", Rows("select JAN, SIIRE, KOSU, URKEI, URKEIS from URTZM" & C_KEY & "103"))
         Assert.Equal(2, CInt(Scalar("select count(*) from URTZT" & C_KEY & "103")))
+
+        ' 同じ名前のファイルをもう一度: 前のエラーの写しは上書きされる
+        File.WriteAllLines(HandyDir & "\" & C_FILE, {L60("0108", 1, "4900000000024", 10, 1, 110), L61("0108", 110, 10, 110, 0)})
+        Syori_UriageHT(HandyDir & "\" & C_FILE)
+        Assert.StartsWith("60,0001,001,0108,4900000000024,", File.ReadAllText(HandyDir & "\Data_Bak\E" & C_FILE))
+    End Sub
+
+    <Fact>
+    Public Sub TotalLinesWithoutItems_EndAndTheSlipTakesTheLastTotalRowsTanto()
+        StartSales()
+        ' 明細なしで税 10 の最終合計行、続いて 1 行だけの入金 (71)
+        PutUriFile(L61("0106", 110, 10, 110, 0), L61("0107", 1000, 0, 1000, 0, "71"))
+        Dim tsk As Task = Task.Run(Sub() Syori_UriageHT(HandyDir & "\" & C_FILE))
+        Assert.True(tsk.Wait(30000), "売上処理が終わらない")
+
+        Assert.Equal("2,1", Rows("select (select count(*) from URTZT" & C_KEY & "106), (select count(*) from URTZT where DENP = 107) from DUAL"))
+        Assert.Equal(7L, gobjURTZ.mlngTANTO)
+    End Sub
+
+    <Fact>
+    Public Sub ReturnedSets_LooseItemsAddUpToTheirOwnSet()
+        StartSales()
+        ' セット A = チョコレート 1 + ボールペン 1、セット B = チョコレート 1 + ボールペン 2
+        Exec("delete from SYOHN where CD in (2000000000011, 2000000000028)")
+        Exec("delete from SETMF where CD in (2000000000011, 2000000000028)")
+        Exec("insert into SYOHN (KAISYA, TENPO, CD, NM, BUMON, URITAX, SETKUB, UKIN, UKINS, DELDATE) values (1, 1, 2000000000011, 'セットA', 10, 1, 1, 300, 330, 0), (1, 1, 2000000000028, 'セットB', 10, 1, 1, 500, 550, 0)")
+        Exec("insert into SETMF (KAISYA, TENPO, CD, GYO, JAN, KOSU, UKIN, UKINS) values (1, 1, 2000000000011, 1, 4901234567894, 1, 150, 165), (1, 1, 2000000000011, 2, 4909876543212, 1, 200, 220)," &
+             " (1, 1, 2000000000028, 1, 4901234567894, 1, 150, 165), (1, 1, 2000000000028, 2, 4909876543212, 2, 200, 220)")
+        ' 返品: どちらも 1 セット、バラの合計との差 (税抜 50) の端数がそれぞれのバラに残る
+        PutUriFile(L60("0109", 1, "2000000000011", 10, -1, -330), L60("0109", 2, "2000000000028", 10, -1, -550), L61("0109", -880, -80, -880, 0))
+        Syori_UriageHT(HandyDir & "\" & C_FILE)
+
+        Assert.Equal("1,0,0|2,0,0", Rows("select GYO, sum(case when BGYO = 0 then URKEI else -URKEI end), sum(case when BGYO = 0 then URKEIS else -URKEIS end) from URTZM" & C_KEY & "109 group by GYO order by GYO"))
     End Sub
 
     <Fact>
