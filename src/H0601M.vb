@@ -131,7 +131,8 @@ Module mod売変31
                 'ReWrite若しくは連番作成
                 intRtn = Syori_UpdateJan(udtSYOHN, udtNewSYOHN, decKOSU)
             End If
-            If intRtn = 1 And gint売変IdoGyo = 1 Then
+            ' Each slip key is listed once, by the first of its lines that is written.
+            If intRtn = 1 Then
                 udtKEY.intKAISYA = gintIni会社
                 udtKEY.intS_DATE = gintPC処理日
                 udtKEY.intTENPO = udtNewSYOHN.mintTENPO
@@ -140,7 +141,9 @@ Module mod売変31
                 udtKEY.intDDATE = gintPC処理日
                 udtKEY.intSEQ = gint売変Seq
                 udtKEY.intDENP = gint売変Seq
-                glstKey_FURI.Add(udtKEY)
+                If Not glstKey_FURI.Contains(udtKEY) Then
+                    glstKey_FURI.Add(udtKEY)
+                End If
             End If
         End If
 
@@ -159,7 +162,8 @@ Module mod売変31
         Dim lngNewJan As Long
         '新JANのチェック
         lngNewJan = GetNewJAN(udtSYOHN.mintMAKER)
-        If lngNewJan = 0 Then
+        ' GetNewJAN gives 0 or -2 when it fails.
+        If lngNewJan <= 0 Then
             Return -2
         End If
         ' The new record starts with the moved pieces as its whole stock. Example: 3 pieces at
@@ -214,8 +218,8 @@ Module mod売変31
 
     ''' <summary>
     ''' Moves the keyed quantity from the old product to an existing in-store code that already
-    ''' carries the new price. Returns -1 when that product cannot be loaded. The transaction
-    ''' only opens after the load succeeds.
+    ''' carries the new price, with both products' stock. Returns -1 when that product cannot be
+    ''' loaded. The transaction only opens after the load succeeds.
     ''' </summary>
     Private Function Syori_FindedJan(ByVal udtSYOHN As clsSYOHN.mclsSYOHN.Data, ByVal lngNewJan As Long, ByVal decKOSU As Decimal) As Integer
         Dim strSQL As String = ""
@@ -245,6 +249,22 @@ Module mod売変31
         If intRtn = 1 Then
             strSQL = MakeSQL_IDO(udtNewSYOHN, decKOSU, 12, 99)
             intRtn = dbWrite(strSQL, dbTransact)
+        End If
+
+        '残数、残高の更新
+        If intRtn = 1 Then
+            ' As in Syori_NewJan, each record moves the pieces at its own prices: the old one
+            ' loses them and the found one gains them.
+            udtSYOHN.mdecZKOSU -= decKOSU
+            udtSYOHN.mdecZDKEI -= decKOSU * udtSYOHN.mdecDKIN
+            udtSYOHN.mdecZUKEI -= decKOSU * udtSYOHN.mdecUKIN
+            intRtn = Update_Syohn(udtSYOHN, dbTransact)
+        End If
+        If intRtn = 1 Then
+            udtNewSYOHN.mdecZKOSU += decKOSU
+            udtNewSYOHN.mdecZDKEI += decKOSU * udtNewSYOHN.mdecDKIN
+            udtNewSYOHN.mdecZUKEI += decKOSU * udtNewSYOHN.mdecUKIN
+            intRtn = Update_Syohn(udtNewSYOHN, dbTransact)
         End If
 
         If intRtn = 1 Then
@@ -360,7 +380,7 @@ Module mod売変31
             ' means the price went down.
             udtSYOHN.mdecUKIN -= udtNewSYOHN.mdecUKIN
             udtSYOHN.mdecUKINS -= udtNewSYOHN.mdecUKINS
-            ' A difference of zero or less takes the upward branch. On the down side the cost
+            ' A difference of zero or less takes the upward branch. On both sides the cost
             ' prices are zeroed so the line carries only the retail difference. MakeSQL_IDO
             ' writes its quantity as 0 unless the transfer code is 99.
             If udtSYOHN.mdecUKIN > 0 Then
@@ -387,7 +407,8 @@ Module mod売変31
                 ' On an upward change the difference is negative, so it is flipped before a
                 ' KUBN 12 line is written, which MakeSQL_IDO keeps positive. Example: old 800
                 ' and new 1000 give -200, flipped to 200, so UKEI is 2000 for 10 in stock.
-                ' DKIN is not zeroed on this side, so DKEI carries the cost times the stock.
+                udtSYOHN.mdecDKIN = 0
+                udtSYOHN.mdecDKINS = 0
                 udtSYOHN.mdecUKIN = udtSYOHN.mdecUKIN * -1
                 udtSYOHN.mdecUKINS = udtSYOHN.mdecUKINS * -1
                 strSQL = MakeSQL_IDO(udtSYOHN, decKOSU, 12, gint売価格上振替CD)
@@ -412,9 +433,14 @@ Module mod売変31
         Dim lngJan As Long = 0
         Dim odrJan As OracleDataReader = Nothing
         Dim subWhereClause As String = ""
+        Dim intTENPO As Integer = udtSyohn.mintTENPO
 
+        ' Under gintSyohnTenpoLock = 1 the products are kept under store 0, as in Create_Syohn.
+        If gintSyohnTenpoLock = 1 Then
+            intTENPO = 0
+        End If
         subWhereClause = subWhereClause & " where KAISYA = " & gintIni会社.ToString
-        subWhereClause &= "   and TENPO = " & udtSyohn.mintTENPO.ToString
+        subWhereClause &= "   and TENPO = " & intTENPO.ToString
         subWhereClause &= "   and SIIRE = " & udtSyohn.mintSIIRE.ToString
         subWhereClause &= "   and MAKER = " & udtSyohn.mintMAKER.ToString
         ' A blank part number is matched with IS NULL because Oracle stores an empty string as

@@ -7,13 +7,14 @@ Public Class PriceChangeTests
     Private Const C_SEED As String = "insert into SYOHN (KAISYA, TENPO, CD, SCD, NM, BUMON, MAKER, SIIRE, URITAX, SIRTAX, ITAK, SETKUB, MKUBN, COLONO, SIZENO, UKIN, UKINS, DKIN, DKINS, ZKOSU, ZDKEI, ZUKEI, DELDATE) values (1, 1, {0}, {0}, '売変{0}', 10, {1}, {2}, 2, 2, 0, 0, 0, 0, 0, {3}, {3}, 400, 400, 10, 4000, {3} * 10, 0)"
 
     ''' <summary>The program's start, the master tables the main screen loads and the per-run numbers of the send (frmToDB.subInitBefore).</summary>
-    Private Function StartSend(Optional ByVal int下振替CD As Integer = 0) As frmToDB
+    Private Function StartSend(Optional ByVal int下振替CD As Integer = 0, Optional ByVal int上振替CD As Integer = 0) As frmToDB
         StartProgram()
         subMF_Index_Get_Tenpo(Nothing)
         subMF_Index_Get_Maker(Nothing)
         subMF_Index_Get_Bumon(Nothing)
         gintPC処理日 = CInt(Today.ToString("yyyyMMdd"))
         gint売価格下振替CD = int下振替CD
+        gint売価格上振替CD = int上振替CD
         gint売変TagGyo = 0
         gint売変IdoGyo = 0
         gobjCommDB.pfcGetIdotzSEQ_999()
@@ -75,7 +76,7 @@ Public Class PriceChangeTests
 
     <Fact>
     Public Sub Send31_OrdinaryCode_RepricesInPlaceForStockOnHand()
-        Dim frm As frmToDB = StartSend(5)
+        Dim frm As frmToDB = StartSend(5, 6)
         Exec(String.Format(C_SEED, 4911111000017L, 1, 100, 1000))
         ' 店 2 の在庫 7 は店 1 の商品に数えない
         Exec("insert into TNATZ (KAISYA, TENPO, HTNO, SEQ, GYO, BGYO, SDATE, JAN, KOSU, DELDATE, TNAERR) values (1, 1, 1, 9002, 1, 0, 20240110, 4911111000017, 8, 0, 0), (1, 2, 1, 9002, 2, 0, 20240110, 4911111000017, 7, 0, 0)")
@@ -88,6 +89,9 @@ Public Class PriceChangeTests
         ' 値札は入力数 3, 売価下振替 (CD 5) は在庫 8 に差額 200: 数量 0, 原価 0, 売価 -1600
         Assert.Equal(O(gint売変Seq, 1, 3D, 800D), Row("select SEQ, GYO, KOSU, UKIN from TAGTR where JAN = 4911111000017"))
         Assert.Equal(O(gint売変Seq, 1, 5, 0D, 0D, 200D, -1600D), Row("select SEQ, GYO, FRKUBN, KOSU, DKEI, UKIN, UKEI from IDOTZ where KUBN = 11 and JAN = 4911111000017"))
+        ' 売価上振替 (CD 6) も差額だけ: 800 → 900 で在庫 8 に原価 0, 売価 +800; 伝票キーは 1 つのまま
+        Assert.Equal(1, Send(frm, "31", 4911111000017L, 900, 3))
+        Assert.Equal(O(gint売変Seq, 2, 6, 0D, 0D, 100D, 800D), Row("select SEQ, GYO, FRKUBN, KOSU, DKEI, UKIN, UKEI from IDOTZ where KUBN = 12 and JAN = 4911111000017"))
         Assert.Equal(gint売変Seq, glstKey_FURI.Single.intSEQ)
     End Sub
 
@@ -119,11 +123,12 @@ Public Class PriceChangeTests
 
         Assert.Equal(1, Send(frm, "31", 4599000000029L, 800, 2))
 
-        ' 一致した既存コードへ 2 個移す: 移動行と値札だけ、商品マスターは書かない
+        ' 一致した既存コードへ 2 個移す: 移動行、値札、両商品の残数・残高 (各自の単価で)
         Assert.Equal(O(4599000000029L, -2D, -2000D, 4599000000036L, 2D, 1600D),
                      Row("select A.JAN, A.KOSU, A.UKEI, B.JAN, B.KOSU, B.UKEI from IDOTZ A, IDOTZ B where A.SEQ = " & gint売変Seq & " and A.KUBN = 11 and B.SEQ = A.SEQ and B.GYO = A.GYO and B.KUBN = 12"))
         Assert.Equal(O(4599000000036L, 2D, 800D), Row("select JAN, KOSU, UKIN from TAGTR where SEQ = " & gint売変Seq))
-        Assert.Equal(2, CInt(Scalar("select count(*) from SYOHN where MAKER = 2 and ZKOSU = 10 and NM like '売変%'")))
+        Assert.Equal(O(8D, 3200D, 8000D, 12D, 4800D, 9600D), Row("select A.ZKOSU, A.ZDKEI, A.ZUKEI, B.ZKOSU, B.ZDKEI, B.ZUKEI from SYOHN A, SYOHN B where A.CD = 4599000000029 and B.CD = 4599000000036"))
+        Assert.Equal(2, CInt(Scalar("select count(*) from SYOHN where MAKER = 2 and NM like '売変%'")))
         Assert.Equal(0, CInt(Scalar("select count(*) from SSYOHN where CD in (4599000000029, 4599000000036)")))
     End Sub
 
@@ -141,6 +146,51 @@ Public Class PriceChangeTests
         Assert.Equal(O(10D, 4000D), Row("select ZKOSU, ZDKEI from SYOHN where CD = 4599000000043"))
         Assert.Equal(1, CInt(Scalar("select count(*) from IDOTZ where SEQ = " & gint売変Seq)))
         Assert.Equal(0, CInt(Scalar("select count(*) from TAGTR where SEQ = " & gint売変Seq)))
+        Assert.Empty(glstKey_FURI)
+        ' 同じ伝票の次の行が書ければ、その伝票のキーを残す
+        Exec(String.Format(C_SEED, 4599000000074L, 1, 200, 1000))
+        Assert.Equal(1, Send(frm, "31", 4599000000074L, 700, 3))
+        Assert.Equal(gint売変Seq, glstKey_FURI.Single.intSEQ)
+    End Sub
+
+    <Fact>
+    Public Sub Send31_InStoreCode_UnderStoreLock_MovesStockToMatchingCodeOfStore0()
+        Dim frm As frmToDB = StartSend()
+        Exec(String.Format(C_SEED, 4599000000050L, 3, 100, 1000))
+        Exec(String.Format(C_SEED, 4599000000067L, 3, 100, 800))
+        Exec("update SYOHN set TENPO = 0 where CD in (4599000000050, 4599000000067)")
+        gintSyohnTenpoLock = 1
+        gobjSYOHN.mintSyohnTenpoLock = 1
+        Try
+            Assert.Equal(1, Send(frm, "31", 4599000000050L, 800, 2))
+        Finally
+            gintSyohnTenpoLock = 0
+            gobjSYOHN.mintSyohnTenpoLock = 0
+        End Try
+
+        ' 店 1 の行でも店 0 の一致コードへ移し、新コードは作らない
+        Assert.Equal(O(4599000000067L, 2D), Row("select JAN, KOSU from IDOTZ where KUBN = 12 and SEQ = " & gint売変Seq))
+        Assert.Equal(O(8D, 12D), Row("select A.ZKOSU, B.ZKOSU from SYOHN A, SYOHN B where A.TENPO = 0 and A.CD = 4599000000050 and B.TENPO = 0 and B.CD = 4599000000067"))
+    End Sub
+
+    <Fact>
+    Public Sub Send31_InStoreCode_LabelSeqNotRebuilt_MakesNoCode()
+        Dim frm As frmToDB = StartSend()
+        Exec(String.Format(C_SEED, 4599000000081L, 4, 100, 1000))
+        ' 区分 3 で連番が 7 桁を超え、LABELSEQ_999 を作り直せない (同名の表がある)
+        Exec("DROP SEQUENCE LABELSEQ_999")
+        Exec("CREATE TABLE LABELSEQ_999 (X INT)")
+        gintJan1Type = 3
+        gobjCommDB.mintLabelSEQ_999 = 10000000
+        Try
+            Assert.Equal(-2, Send(frm, "31", 4599000000081L, 800, 3))
+        Finally
+            gintJan1Type = 0
+            Exec("DROP TABLE LABELSEQ_999")
+            Exec("CREATE SEQUENCE LABELSEQ_999 MINVALUE 1 MAXVALUE 99999 CYCLE")
+        End Try
+
+        Assert.Equal(0, CInt(Scalar("select count(*) from SYOHN where CD < 0")))
         Assert.Empty(glstKey_FURI)
     End Sub
 
