@@ -246,7 +246,7 @@ Module mod仕入
             End If
 
             '粗利益額(税込)の計算は粗利益額(税抜)の計上で行なう。
-            .decSDKEI = fncRound(.decSDKIN * Math.Abs(.decKOSU), 0, gintRound歩積_原価)
+            .decSDKEI = fncRound(.decSDKIN * .decKOSU, 0, gintRound歩積_原価)
             .decSDKEIS = fncGet税込額(.decSDKEI, gintRound歩積_原価, udtSYOHN.mintBUMON, gintPC処理日)
             .decSDKEIN = .decSDKEI
             .decSKKEI = .decSDKEI
@@ -565,6 +565,7 @@ Module mod仕入
             .mudtT.decTSKKEIS = .mudtT.decTSKKEIS + udtM.decSKKEIS
             .mudtT.decTSKKEIN = .mudtT.decTSKKEIN + udtM.decSKKEIN
             .mudtT.decSZEI_TAISYO_SD = .mudtT.decSZEI_TAISYO_SD + udtM.decSDKEI
+            .mudtT.decSZEI_TAISYO_SK = .mudtT.decSZEI_TAISYO_SK + udtM.decSDKEI
 
         End With
 
@@ -604,6 +605,7 @@ Module mod仕入
             .mudtT.decTSKKEI = 0
             .mudtT.decTSKKEIN = 0
             .mudtT.decTSKKEIS = 0
+            .mudtT.decSZEI_TAISYO_SD = 0
             .mudtT.decSZEI_TAISYO_SK = 0
         End With
 

@@ -349,10 +349,9 @@ Module mod仕入Mate2
         End If
 
 
-        ' Math.Abs keeps the net cost total positive on return lines, while the cost and sell
-        ' totals below keep the sign. For example, net cost 100 and quantity -2 give 200 here, but
-        ' decDKEI gets -2 times the cost.
-        udtM.decSDKEI = fncRound(udtM.decSDKIN * Math.Abs(udtM.decKOSU), 0, gintRound歩積_原価)               '20121022  decSDKEI 原価から歩積金額を引いた額に変更
+        ' Like the cost and sell totals below, the net cost total keeps the sign of the quantity.
+        ' For example, net cost 100 and quantity -2 give -200.
+        udtM.decSDKEI = fncRound(udtM.decSDKIN * udtM.decKOSU, 0, gintRound歩積_原価)               '20121022  decSDKEI 原価から歩積金額を引いた額に変更
         udtM.decSDKEIS = fncGet税込額(udtM.decSDKEI, gintRound歩積_原価, udtSYOHN.mintBUMON, gintPC処理日)
         udtM.decSDKEIN = udtM.decSDKEI
         udtM.decSKKEI = udtM.decSDKEI                                                           '20120222【バラ？】商品の単価、数量より値を取得
@@ -1003,7 +1002,7 @@ Module mod仕入Mate2
                     '上代
                     .intZKOSIN = 0
                     '1.0.8
-                    If udtSYOHN.mintSIRTAX = 1 Then
+                    If udtB.intTAXKUBN = 1 Then
                         udtB.decDKINN = udtB.decDKINS
                         udtB.decUKINN = udtB.decUKINS
 
@@ -1086,6 +1085,7 @@ Module mod仕入Mate2
                     .intHINBAN_Flag = 0
 
                     ' 品名取得
+                    .strNAME = ""
                     If .intMAKER <> 0 And Trim(.strHINBAN) <> "" Then
                         gobjHinban.mintKAISYA = gintIni会社
                         gobjHinban.mintMAKER = .intMAKER

@@ -1,6 +1,7 @@
 ' 仕入 (区分 21/22/23) と返品 (50/53): 送信画面の fncToDBfromHT が受信済ファイルを 1 行ずつ読み、
 ' 伝票の切替で mod仕入 / mod返品 (Mate-I)、mod仕入Mate2 / mod返品Mate2 (Mate-II) から clsSITZ で SITZT / SITZM へ書く道
 Imports System.IO
+Imports System.Reflection
 Imports H0601MH
 
 Public Class PurchaseTests
@@ -65,6 +66,7 @@ Public Class PurchaseTests
     Public Sub Dispose() Implements IDisposable.Dispose
         gintIniMATE = 1
         gblnErrOK = False
+        gblnMate2UseSyohn = False
         Exec("update SYOHN set HINBAN = null, COLONO = null, SIZENO = null, KISETU = null where CD = 4901234567894")
     End Sub
 
@@ -106,6 +108,42 @@ Public Class PurchaseTests
         Assert.Equal({"1 101 1 5", "1 101 2 3", "1 102 1 2", "1 102 1 4", "2 201 1 -2", "2 " & key.intDENP & " 1 -1"},
                      gdtbMonitor.DefaultView.Cast(Of DataRowView).Select(Function(r) r("KUBN").ToString & " " & r("DENP").ToString & " " &
                                                                             r("GYO").ToString & " " & CDec(r("KOSU")).ToString("0.###")))
+    End Sub
+
+    <Fact>
+    Public Sub SendMate1_MinusPurchase_GrossProfitKeepsTheSign_TaxBaseIsPerSlip()
+        Dim frm As frmToDB = StartSend(1)
+
+        ' 伝票 101 は数量 -2 の仕入、102 は 3
+        Assert.Equal("CC", SendFile(frm, Row("21", 101, 4901234567894L, -2, 100), Row("21", 102, 4901234567894L, 3, 100)))
+
+        ' 粗利益原価計は数量の符号のまま、粗利益の課税対象 (SD・SK) と税額は伝票ごと
+        Assert.Equal({"101 -200 -200 -200 -200 -20", "102 300 300 300 300 30"},
+                     Rows("select DENP, TDKEI, TSDKEI, SZEI_TAISYO_SD, SZEI_TAISYO_SK, TAXSKKIN from SITZT order by SEQ"))
+    End Sub
+
+    <Fact>
+    Public Sub SendMate2Syohn_MinusSetLine_GrossProfitKeepsTheSign_PartsTakeTheirOwnTaxAndName()
+        Dim frm As frmToDB = StartSend(2)
+        gblnMate2UseSyohn = True
+        ' 外税 (0) のセットの構成品は内税 (1)、品番マスタに品名があるのは 1 行目の品番 CH-01 だけ
+        Exec("insert into SYOHN (KAISYA, TENPO, CD, NM, BUMON, MAKER, SIIRE, URITAX, SIRTAX, ITAK, SETKUB, UKIN, UKINS, DKIN, DKINS, DELDATE) values " &
+             "(1, 1, 4912010000014, '外税セット', 20, 1, 100, 1, 0, 0, 1, 500, 550, 300, 330, 0)")
+        Exec("insert into SETMF (KAISYA, TENPO, CD, GYO, JAN, KOSU, DKIN, DKINS, UKIN, UKINS) values " &
+             "(1, 1, 4912010000014, 1, 4901234567894, 2, 90, 99, 140, 154), (1, 1, 4912010000014, 2, 4909876543212, 1, 110, 121, 190, 209)")
+        Exec("delete from HINBAN")
+        Exec("insert into HINBAN (KAISYA, MAKER, HINBAN, NM) values (1, 1, 'CH-01', 'チョコ品番')")
+        Dim strRowData(13) As String
+        subToArrayHtFormat("A" & Row("21", 701, 4912010000014L, -2, 100), strRowData)
+        Assert.Equal(0, CInt(CallPrivate(frm, "fncSet_WriteData", New Object() {strRowData})))
+
+        ' バラの N 金額は構成品の課税区分 (内税) から、品名は前の構成品のものを引き継がない
+        Dim lstBara = DirectCast(GetType(mod仕入Mate2).GetField("mlstBara", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), List(Of clsSITZ.ClsSITZ.Data_M))
+        Assert.Equal({"4901234567894 99 -396 チョコ品番", "4909876543212 121 -242 "},
+                     lstBara.Select(Function(b) String.Join(" ", b.lngJAN, b.decDKINN.ToString("0.###"), b.decDKEIN.ToString("0.###"), b.strNAME)))
+        ' 粗利益原価計と粗利益の税額は数量の符号のまま
+        Assert.True(fnc仕入Mate2_1伝票_Insert())
+        Assert.Equal({"-600 -600 -600 -60"}, Rows("select TDKEI, TSDKEI, SZEI_TAISYO_SK, TAXSKKIN from SITZT"))
     End Sub
 
     <Fact>
