@@ -266,18 +266,18 @@ Public Class frmToDB
         'エラーデータファイルのバックアップ
         strFileName = System.Windows.Forms.Application.StartupPath & C_DIR_HANDY & "\HtErr.dat"
         If My.Computer.FileSystem.FileExists(strFileName) = True Then
-            ' This CopyFile overload does not overwrite, so a backup with the same name already in
-            ' Data_Bak makes it throw. HtErr.dat is cleared for every file but HtBaihen.dat only
-            ' once per run, so each B copy also holds 売変 rows from earlier files of the run.
+            ' A backup with the same name already in Data_Bak is overwritten. HtErr.dat is cleared
+            ' for every file but HtBaihen.dat only once per run, so each B copy also holds 売変 rows
+            ' from earlier files of the run.
             strWrkFileName = gstrAPL_PATH & C_DIR_HANDY & "\Data_Bak\E" & strWkName
-            My.Computer.FileSystem.CopyFile(strFileName, strWrkFileName)
+            My.Computer.FileSystem.CopyFile(strFileName, strWrkFileName, True)
         End If
 
         '売価変更ファイルのバックアップ
         strFileName = System.Windows.Forms.Application.StartupPath & C_DIR_HANDY & "\HtBaihen.dat"
         If My.Computer.FileSystem.FileExists(strFileName) = True Then
             strWrkFileName = gstrAPL_PATH & C_DIR_HANDY & "\Data_Bak\B" & strWkName
-            My.Computer.FileSystem.CopyFile(strFileName, strWrkFileName)
+            My.Computer.FileSystem.CopyFile(strFileName, strWrkFileName, True)
         End If
 
         '受信ログ作成
@@ -481,73 +481,76 @@ Public Class frmToDB
         gintFileNum = FreeFile()
         FileOpen(gintFileNum, strFileName, OpenMode.Random, OpenAccess.ReadWrite, OpenShare.Default, intRecSize)
 
-        ' Integer division, so a trailing part shorter than one record is not read.
-        mlngRecCount = LOF(gintFileNum) \ intRecSize
+        Try
+            ' Integer division, so a trailing part shorter than one record is not read.
+            mlngRecCount = LOF(gintFileNum) \ intRecSize
 
-        ' Maximum is one above the record count, so Value, which is at most the record count,
-        ' stays in range.
-        frmH0601MT.ProgressBar1.Maximum = CInt(mlngRecCount + 1)
-        frmH0601MT.ProgressBar1.Visible = True
+            ' Maximum is one above the record count, so Value, which is at most the record count,
+            ' stays in range.
+            frmH0601MT.ProgressBar1.Maximum = CInt(mlngRecCount + 1)
+            frmH0601MT.ProgressBar1.Visible = True
 
-        For lngRecNum = 1 To mlngRecCount
-            ' FileGet fills a fixed-length string up to its current length, so the buffer is sized
-            ' to a whole record before each read.
-            str1Line = Space(intRecSize)
-            FileGet(gintFileNum, str1Line, lngRecNum, True)
-            glngNowRecNum = lngRecNum
-            Select Case str1Line.Substring(0, 1)
-                Case "A", "B"
-                    mint対象件数 += 1
+            For lngRecNum = 1 To mlngRecCount
+                ' FileGet fills a fixed-length string up to its current length, so the buffer is sized
+                ' to a whole record before each read.
+                str1Line = Space(intRecSize)
+                FileGet(gintFileNum, str1Line, lngRecNum, True)
+                glngNowRecNum = lngRecNum
+                Select Case str1Line.Substring(0, 1)
+                    Case "A", "B"
+                        mint対象件数 += 1
 
-                    Call subToArrayHtFormat(str1Line, strRowData)
+                        Call subToArrayHtFormat(str1Line, strRowData)
 
-                    ' The pending slip is sent before this row is added, so a change of slip,
-                    ' store or kind never puts this row into the previous insert.
-                    Call subCheckDbInsert(strRowData)
+                        ' The pending slip is sent before this row is added, so a change of slip,
+                        ' store or kind never puts this row into the previous insert.
+                        Call subCheckDbInsert(strRowData)
 
-                    intRet = fncSet_WriteData(strRowData)   '書込み
-                    ' The flag follows fncSet_WriteData's result only. The slip inserts made later
-                    ' in subCheckDbInsert and subCheckInsert do not change it.
-                    Select Case fncReWriteFlg_B_E(lngRecNum, fncMake1Line(strRowData), intRet)
-                        Case 0
+                        intRet = fncSet_WriteData(strRowData)   '書込み
+                        ' The flag follows fncSet_WriteData's result only. The slip inserts made later
+                        ' in subCheckDbInsert and subCheckInsert do not change it.
+                        Select Case fncReWriteFlg_B_E(lngRecNum, fncMake1Line(strRowData), intRet)
+                            Case 0
 
-                        Case Else
-                            strRtn = "ﾌﾗｸﾞ桁の更新失敗、処理を中止します。"
-                            Call subPutLog(strRtn & " Ret=" & intRet.ToString)
-                            ' Leaving the loop still runs subCheckInsert below, so rows already
-                            ' gathered are inserted. The non-empty message makes ExecuteToDB skip
-                            ' removing the finished rows.
-                            Exit For
-                    End Select
+                            Case Else
+                                strRtn = "ﾌﾗｸﾞ桁の更新失敗、処理を中止します。"
+                                Call subPutLog(strRtn & " Ret=" & intRet.ToString)
+                                ' Leaving the loop still runs subCheckInsert below, so rows already
+                                ' gathered are inserted. The non-empty message makes ExecuteToDB skip
+                                ' removing the finished rows.
+                                Exit For
+                        End Select
 
-                Case "C"
+                    Case "C"
 
-                Case "E"    'ｴﾗｰﾃﾞｰﾀ再度送信分に本部でｴﾗｰが発生し、再度ｴﾗｰになったﾃﾞｰﾀ
+                    Case "E"    'ｴﾗｰﾃﾞｰﾀ再度送信分に本部でｴﾗｰが発生し、再度ｴﾗｰになったﾃﾞｰﾀ
 
-                ' A flag other than A, B, C or E counts as a target row and stops the file here.
-                Case Else
-                    mint対象件数 += 1
-                    'フォーマットエラー戻し
-                    strRtn = "不正な受信データです、処理を中止します。"
-                    Call subPutLog(strRtn & " Line=" & str1Line)
-                    Exit For
-            End Select
-            ' Updates the bar every 10 rows. During the run btnClose is disabled and btn実行 hidden,
-            ' so messages pumped by DoEvents cannot close the form or start another run.
-            If lngRecNum Mod 10 = 0 Then
-                frmH0601MT.ProgressBar1.Value = CInt(lngRecNum)
-                frmH0601MT.ProgressBar1.Refresh()      '高速で更新されグレーになる場合あり（再描画）
-                System.Windows.Forms.Application.DoEvents()
-            End If
-        Next
+                    ' A flag other than A, B, C or E counts as a target row and stops the file here.
+                    Case Else
+                        mint対象件数 += 1
+                        'フォーマットエラー戻し
+                        strRtn = "不正な受信データです、処理を中止します。"
+                        Call subPutLog(strRtn & " Line=" & str1Line)
+                        Exit For
+                End Select
+                ' Updates the bar every 10 rows. During the run btnClose is disabled and btn実行 hidden,
+                ' so messages pumped by DoEvents cannot close the form or start another run.
+                If lngRecNum Mod 10 = 0 Then
+                    frmH0601MT.ProgressBar1.Value = CInt(lngRecNum)
+                    frmH0601MT.ProgressBar1.Refresh()      '高速で更新されグレーになる場合あり（再描画）
+                    System.Windows.Forms.Application.DoEvents()
+                End If
+            Next
 
-        ' Sends the last slip of the file, which has no following row to trigger its insert.
-        Call subCheckInsert()
-        Dim intFiles(0) As Integer
+            ' Sends the last slip of the file, which has no following row to trigger its insert.
+            Call subCheckInsert()
+        Finally
+            Dim intFiles(0) As Integer
 
-        intFiles(0) = gintFileNum
+            intFiles(0) = gintFileNum
 
-        FileClose(intFiles)
+            FileClose(intFiles)
+        End Try
         Return strRtn
 
     End Function
@@ -602,9 +605,9 @@ Public Class frmToDB
             ret = True
         End If
 
-        ' Supplier and 帳合 only split slips for kinds 20-23 and 50-53. CType throws on a kind that
-        ' is not numeric.
-        Select Case CType(strRowData(0), Integer)
+        ' Supplier and 帳合 only split slips for kinds 20-23 and 50-53. A kind that is not numeric
+        ' counts as 0 here and is rejected later by fncCheckNumeric.
+        Select Case If(IsNumeric(strRowData(0)), CInt(strRowData(0)), 0)
             Case 20 To 23, 50 To 53     '仕入返品の伝票内で親小が異なったら
                 If strRowData(10) <> gstrCyouai Then
                     ret = True

@@ -110,9 +110,9 @@ Module modToDB
         End If
 
         Dim strDate As String
-        ' Field 6 is read as yyMMdd and becomes "20yy/MM/dd". It needs at least 4 characters or
-        ' Insert throws. This line runs even when an earlier check has already failed.
-        strDate = "20" & strRowData(6).Insert(2, "/").Insert(5, "/")
+        ' Field 6 is read as yyMMdd and becomes "20yy/MM/dd". Fewer than 4 characters give "",
+        ' which fails IsDate.
+        strDate = If(Len(strRowData(6)) < 4, "", "20" & strRowData(6).Insert(2, "/").Insert(5, "/"))
 
         If fncCheckNumeric = "" Then
             If Not IsDate(strDate) Then
@@ -200,11 +200,11 @@ Module modToDB
                 ' The serializer type must match the list's element type, otherwise Serialize
                 ' throws.
                 Dim xmlSerializer As New XmlSerializer(GetType(List(Of clsSITZ.ClsSITZ.Data_Key)))
-                Dim sw As New StreamWriter(strXmlFileName, False, New System.Text.UTF8Encoding(False))
+                Using sw As New StreamWriter(strXmlFileName, False, New System.Text.UTF8Encoding(False))
 
-                'シリアル化し、XMLファイルに保存する
-                xmlSerializer.Serialize(sw, mod仕入.glstKey_SITZ)
-                sw.Close()
+                    'シリアル化し、XMLファイルに保存する
+                    xmlSerializer.Serialize(sw, mod仕入.glstKey_SITZ)
+                End Using
                 ' The list is cleared after saving so the next call doesn't write these keys
                 ' again.
                 mod仕入.glstKey_SITZ.Clear()
@@ -218,11 +218,11 @@ Module modToDB
 
                 strXmlFileName = strDir & strRcvFileName.Replace("Ht.dat", "_IDOT.xml")
                 Dim xmlSerializer As New XmlSerializer(GetType(List(Of clsIDOT.ClsIDOT.Data_Key)))
-                Dim sw As New StreamWriter(strXmlFileName, False, New System.Text.UTF8Encoding(False))
+                Using sw As New StreamWriter(strXmlFileName, False, New System.Text.UTF8Encoding(False))
 
-                'シリアル化し、XMLファイルに保存する
-                xmlSerializer.Serialize(sw, mod移動.glstKey_IDOT)
-                sw.Close()
+                    'シリアル化し、XMLファイルに保存する
+                    xmlSerializer.Serialize(sw, mod移動.glstKey_IDOT)
+                End Using
                 mod移動.glstKey_IDOT.Clear()
 
             End If
@@ -235,11 +235,11 @@ Module modToDB
                 strXmlFileName = strDir & strRcvFileName.Replace("Ht.dat", "_FURI.xml")
                 ' The stock-move list is serialized with the transfer key type.
                 Dim xmlSerializer As New XmlSerializer(GetType(List(Of clsIDOT.ClsIDOT.Data_Key)))
-                Dim sw As New StreamWriter(strXmlFileName, False, New System.Text.UTF8Encoding(False))
+                Using sw As New StreamWriter(strXmlFileName, False, New System.Text.UTF8Encoding(False))
 
-                'シリアル化し、XMLファイルに保存する
-                xmlSerializer.Serialize(sw, mod在庫振替.glstKey_FURI)
-                sw.Close()
+                    'シリアル化し、XMLファイルに保存する
+                    xmlSerializer.Serialize(sw, mod在庫振替.glstKey_FURI)
+                End Using
                 mod在庫振替.glstKey_FURI.Clear()
 
             End If
@@ -251,11 +251,11 @@ Module modToDB
 
                 strXmlFileName = strDir & strRcvFileName.Replace("Ht.dat", "_TANA.xml")
                 Dim xmlSerializer As New XmlSerializer(GetType(List(Of clsTNAT.ClsTNAT.Data_Key)))
-                Dim sw As New StreamWriter(strXmlFileName, False, New System.Text.UTF8Encoding(False))
+                Using sw As New StreamWriter(strXmlFileName, False, New System.Text.UTF8Encoding(False))
 
-                'シリアル化し、XMLファイルに保存する
-                xmlSerializer.Serialize(sw, mod棚卸.glstKey_TANA)
-                sw.Close()
+                    'シリアル化し、XMLファイルに保存する
+                    xmlSerializer.Serialize(sw, mod棚卸.glstKey_TANA)
+                End Using
                 mod棚卸.glstKey_TANA.Clear()
 
             End If

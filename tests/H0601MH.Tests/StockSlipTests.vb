@@ -114,4 +114,38 @@ Public Class StockSlipTests
         Assert.Equal(52, CInt(Scalar("select TANA from TNATZ where TENPO = 1 and HTNO = 9 and SEQ = " & glstKey_TANA.Single.intSEQ)))
     End Sub
 
+    <Fact>
+    Public Sub NonNumericKindOrShortDate_IsRejectedWithItsMessage()
+        Dim frm As frmToDB = StartSend()
+        ' 区分が数値でない行は伝票の切替判定で止まらず、数値チェックのメッセージでエラーデータへ (E)
+        Assert.Equal("E", SendFile(frm, Row("9X", "00000041", 4901234567894L, 1)))
+        Assert.Equal({"9X,0001,009,00000041,4901234567894,000001,261215,093000,00007,000000,区分コードが数値でない 9X, , "},
+                     File.ReadAllLines(Path.Combine(gstrAPL_PATH, "Handy", "HtErr.dat")))
+        ' 日付欄が空でもメッセージを返す (前の欄が不正ならそのメッセージ)
+        Dim strRow() As String = {"10", "0001", "009", "00000041", "4901234567894", "000001", "", "093000", "00007", "000000"}
+        Assert.Equal("日付の値が不正 ", fncCheckNumeric(strRow))
+        strRow(0) = "9X"
+        Assert.Equal("区分コードが数値でない 9X", fncCheckNumeric(strRow))
+    End Sub
+
+    <Fact>
+    Public Sub SameFileNameSentAgain_OverwritesItsErrorBackup()
+        Dim frm As frmToDB = StartSend()
+        Dim strFile As String = Path.Combine(gstrAPL_PATH, "Handy", "261215093000Ht.dat")
+        Dim strBak As String = Path.Combine(gstrAPL_PATH, "Handy", "Data_Bak", "E261215093000Ht.dat")
+        Directory.CreateDirectory(Path.GetDirectoryName(strBak))
+        If File.Exists(strBak) Then File.Delete(strBak)
+        frm.NnsTxt処理日付.Text = "2026/12/15"
+        ' 同じ名前のファイルが 2 度届く: 1 度目は同じ店どうしの移動、2 度目は入庫店舗 未登録。E バックアップは後のもの
+        For Each strHanyo As String In {"00010001", "00010099"}
+            File.WriteAllText(strFile, "A" & Row("40", strHanyo, 4909876543212L, 1) & vbCrLf)
+            Using msg As New MessageCatcher
+                Assert.Equal(0, CallPrivate(frm, "ExecuteToDB", strFile))
+                Assert.Empty(msg.Texts)
+            End Using
+            Assert.Contains("40,0001,009," & strHanyo & ",", File.ReadAllText(strBak))
+        Next
+        File.Delete(strFile)
+    End Sub
+
 End Class
