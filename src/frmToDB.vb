@@ -266,18 +266,18 @@ Public Class frmToDB
         'エラーデータファイルのバックアップ
         strFileName = System.Windows.Forms.Application.StartupPath & C_DIR_HANDY & "\HtErr.dat"
         If My.Computer.FileSystem.FileExists(strFileName) = True Then
-            ' This CopyFile overload does not overwrite, so a backup with the same name already in
-            ' Data_Bak makes it throw. HtErr.dat is cleared for every file but HtBaihen.dat only
-            ' once per run, so each B copy also holds 売変 rows from earlier files of the run.
+            ' A backup with the same name already in Data_Bak is overwritten. HtErr.dat is cleared
+            ' for every file but HtBaihen.dat only once per run, so each B copy also holds 売変 rows
+            ' from earlier files of the run.
             strWrkFileName = gstrAPL_PATH & C_DIR_HANDY & "\Data_Bak\E" & strWkName
-            My.Computer.FileSystem.CopyFile(strFileName, strWrkFileName)
+            My.Computer.FileSystem.CopyFile(strFileName, strWrkFileName, True)
         End If
 
         '売価変更ファイルのバックアップ
         strFileName = System.Windows.Forms.Application.StartupPath & C_DIR_HANDY & "\HtBaihen.dat"
         If My.Computer.FileSystem.FileExists(strFileName) = True Then
             strWrkFileName = gstrAPL_PATH & C_DIR_HANDY & "\Data_Bak\B" & strWkName
-            My.Computer.FileSystem.CopyFile(strFileName, strWrkFileName)
+            My.Computer.FileSystem.CopyFile(strFileName, strWrkFileName, True)
         End If
 
         '受信ログ作成
@@ -481,6 +481,7 @@ Public Class frmToDB
         gintFileNum = FreeFile()
         FileOpen(gintFileNum, strFileName, OpenMode.Random, OpenAccess.ReadWrite, OpenShare.Default, intRecSize)
 
+        Try
         ' Integer division, so a trailing part shorter than one record is not read.
         mlngRecCount = LOF(gintFileNum) \ intRecSize
 
@@ -543,11 +544,13 @@ Public Class frmToDB
 
         ' Sends the last slip of the file, which has no following row to trigger its insert.
         Call subCheckInsert()
+        Finally
         Dim intFiles(0) As Integer
 
         intFiles(0) = gintFileNum
 
         FileClose(intFiles)
+        End Try
         Return strRtn
 
     End Function
@@ -602,9 +605,9 @@ Public Class frmToDB
             ret = True
         End If
 
-        ' Supplier and 帳合 only split slips for kinds 20-23 and 50-53. CType throws on a kind that
-        ' is not numeric.
-        Select Case CType(strRowData(0), Integer)
+        ' Supplier and 帳合 only split slips for kinds 20-23 and 50-53. A kind that is not numeric
+        ' counts as 0 here and is rejected later by fncCheckNumeric.
+        Select Case If(IsNumeric(strRowData(0)), CInt(strRowData(0)), 0)
             Case 20 To 23, 50 To 53     '仕入返品の伝票内で親小が異なったら
                 If strRowData(10) <> gstrCyouai Then
                     ret = True
