@@ -595,9 +595,9 @@ Module mod移動
         SQL += " FROM IDOTZ A, SYOHN B"
         SQL += " WHERE "
         SQL += "      A.KAISYA = " & gintIni会社
-        SQL += "  AND A.S_DATE in ( " & String.Join(",", S_Date) & " )"
-        SQL += "  AND A.TENPO in ( " & String.Join(",", Atens) & " )"
-        SQL += "  AND A.SEQ   in ( " & String.Join(",", Seqs) & " )"
+        ' Rows are matched on the exact keys (date, store and sequence of one key together).
+        SQL += "  AND ( " & String.Join(" OR ", Enumerable.Range(0, lstKey.Count).Select(Function(j) _
+            "(A.S_DATE = " & S_Date(j) & " AND A.TENPO = " & Atens(j) & " AND A.SEQ = " & Seqs(j) & ")")) & " )"
         SQL += "  AND (A.DELDATE = 0 OR A.DELDATE = 99999999)"        '無効なデータは除外する
         ' Only top-level lines are shown; set components (BGYO <> 0) are excluded.
         SQL += "  AND A.BGYO = 0 "

@@ -710,14 +710,11 @@ Module mod仕入
         strSQL = strSQL & "  AND G.KAISYA = " & gintIni会社.ToString
         strSQL = strSQL & "  AND (G.DELDATE = 0 OR G.DELDATE = 99999999)"
 
-        ' Each key column is matched on its own IN list, so rows are returned when every column
-        ' value appears somewhere in the lists, not only the exact key combinations. An empty key
-        ' list leaves every IN list empty.
-        strSQL = strSQL & "  AND G.S_DATE in ( " & String.Join(",", arrS_DATE) & " )"
-        strSQL = strSQL & "  AND G.TENPO in ( " & String.Join(",", arrTENPO) & " )"
-        strSQL = strSQL & "  AND G.SIIRE in ( " & String.Join(",", arrSIIRE) & " )"
-        strSQL = strSQL & "  AND G.DDATE in ( " & String.Join(",", arrDDATE) & " )"
-        strSQL = strSQL & "  AND G.SEQ  in ( " & String.Join(",", arrSEQ) & " )"
+        ' Rows are matched on the exact key combinations. An empty key list leaves the key
+        ' condition empty.
+        strSQL = strSQL & "  AND ( " & String.Join(" OR ", Enumerable.Range(0, lstKey.Count).Select(Function(j) _
+            "(G.S_DATE = " & arrS_DATE(j) & " AND G.TENPO = " & arrTENPO(j) & " AND G.SIIRE = " & arrSIIRE(j) &
+            " AND G.DDATE = " & arrDDATE(j) & " AND G.SEQ = " & arrSEQ(j) & ")")) & " )"
 
         ' (+) is Oracle outer-join syntax, so lines with no product master still return, with a
         ' blank name and zero cost.

@@ -134,11 +134,10 @@ Module mod在庫振替
         strsql += " FROM IDOTZ A, SYOHN B"
         strsql += " WHERE "
         strsql += "      A.KAISYA = " & gintIni会社
-        ' Each IN list is matched on its own, so keys (store 1, SEQ 5) and (store 2, SEQ 6) also
+        ' Rows are matched on the exact keys, so keys (store 1, SEQ 5) and (store 2, SEQ 6) do not
         ' select store 1, SEQ 6.
-        strsql += "  AND A.S_DATE in ( " & String.Join(",", s_datearray) & " )"                                             'SQL_INパラメーター用-PC日付
-        strsql += "  AND A.TENPO in ( " & String.Join(",", tempoarray) & " )"                                               'SQL_INパラメーター用-店舗
-        strsql += "  AND A.SEQ   in ( " & String.Join(",", seqarray) & " )"                                                 'SQL_INパラメーター用-SEQ
+        strsql += "  AND ( " & String.Join(" OR ", Enumerable.Range(0, lstKey.Count).Select(Function(j) _
+            "(A.S_DATE = " & s_datearray(j) & " AND A.TENPO = " & tempoarray(j) & " AND A.SEQ = " & seqarray(j) & ")")) & " )"
         strsql += "  AND (A.DELDATE = 0 OR A.DELDATE = 99999999)"
         strsql += "  AND A.BGYO = 0 "
         ' Oracle (+) outer joins keep transfer rows that have no product, and their name falls
