@@ -133,9 +133,8 @@ Module mod移動
                 udtM.decDKINS = 0
             End If
 
-            ' Unlike the totals below, this uses the absolute quantity, so this total stays
-            ' positive for a negative quantity.
-            udtM.decSDKEI = fncRound(udtM.decSDKIN * Math.Abs(udtM.decKOSU), 0, gintRound歩積_原価)
+            ' Like the totals below, this total keeps the sign of the quantity.
+            udtM.decSDKEI = fncRound(udtM.decSDKIN * udtM.decKOSU, 0, gintRound歩積_原価)
             udtM.decSDKEIS = fncGet税込額(udtM.decSDKEI, gint端数処理, udtSYOHN.mintBUMON, gintPC処理日)
         End If
 

@@ -393,8 +393,8 @@ Module mod仕入
 
                     .intZKOSIN = 0
 
-                    ' The N fields follow the parent product's tax kind, not the component's.
-                    If udtSYOHN.mintSIRTAX = 1 Then
+                    ' The N fields follow the component's own tax kind, not the parent product's.
+                    If .intTAXKUBN = 1 Then
                         .decDKINN = .decDKINS
                         .decUKINN = .decUKINS
                         .decDKEIN = .decDKEIS

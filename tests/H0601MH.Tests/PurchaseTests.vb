@@ -111,7 +111,7 @@ Public Class PurchaseTests
     End Sub
 
     <Fact>
-    Public Sub SendMate1_MinusPurchase_GrossProfitKeepsTheSign_TaxBaseIsPerSlip()
+    Public Sub SendMate1_MinusPurchase_GrossProfitKeepsTheSign_TaxBaseIsPerSlip_SetPartsTakeTheirOwnTax()
         Dim frm As frmToDB = StartSend(1)
 
         ' 伝票 101 は数量 -2 の仕入、102 は 3
@@ -120,6 +120,15 @@ Public Class PurchaseTests
         ' 粗利益原価計は数量の符号のまま、粗利益の課税対象 (SD・SK) と税額は伝票ごと
         Assert.Equal({"101 -200 -200 -200 -200 -20", "102 300 300 300 300 30"},
                      Rows("select DENP, TDKEI, TSDKEI, SZEI_TAISYO_SD, SZEI_TAISYO_SK, TAXSKKIN from SITZT order by SEQ"))
+
+        ' 外税 (0) のセット 2 個の仕入: 構成品 (内税 1) の N 金額は構成品の課税区分から
+        Exec("insert into SYOHN (KAISYA, TENPO, CD, NM, BUMON, MAKER, SIIRE, URITAX, SIRTAX, ITAK, SETKUB, UKIN, UKINS, DKIN, DKINS, DELDATE) values " &
+             "(1, 1, 4912010000014, '外税セット', 20, 1, 100, 1, 0, 0, 1, 500, 550, 300, 330, 0)")
+        Exec("insert into SETMF (KAISYA, TENPO, CD, GYO, JAN, KOSU, DKIN, DKINS, UKIN, UKINS) values " &
+             "(1, 1, 4912010000014, 1, 4901234567894, 2, 90, 99, 140, 154), (1, 1, 4912010000014, 2, 4909876543212, 1, 110, 121, 190, 209)")
+        Assert.Equal("C", SendFile(frm, Row("21", 103, 4912010000014L, 2, 100)))
+        Assert.Equal({"4901234567894 99 396 154 616", "4909876543212 121 242 209 418"},
+                     Rows("select JAN, DKINN, DKEIN, UKINN, UKEIN from SITZM where DENP = 103 and BGYO > 0 order by BGYO"))
     End Sub
 
     <Fact>
