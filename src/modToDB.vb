@@ -202,8 +202,8 @@ Module modToDB
                 Dim xmlSerializer As New XmlSerializer(GetType(List(Of clsSITZ.ClsSITZ.Data_Key)))
                 Using sw As New StreamWriter(strXmlFileName, False, New System.Text.UTF8Encoding(False))
 
-                    'シリアル化し、XMLファイルに保存する
-                    xmlSerializer.Serialize(sw, mod仕入.glstKey_SITZ)
+                'シリアル化し、XMLファイルに保存する
+                xmlSerializer.Serialize(sw, mod仕入.glstKey_SITZ)
                 End Using
                 ' The list is cleared after saving so the next call doesn't write these keys
                 ' again.
@@ -220,8 +220,8 @@ Module modToDB
                 Dim xmlSerializer As New XmlSerializer(GetType(List(Of clsIDOT.ClsIDOT.Data_Key)))
                 Using sw As New StreamWriter(strXmlFileName, False, New System.Text.UTF8Encoding(False))
 
-                    'シリアル化し、XMLファイルに保存する
-                    xmlSerializer.Serialize(sw, mod移動.glstKey_IDOT)
+                'シリアル化し、XMLファイルに保存する
+                xmlSerializer.Serialize(sw, mod移動.glstKey_IDOT)
                 End Using
                 mod移動.glstKey_IDOT.Clear()
 
@@ -237,8 +237,8 @@ Module modToDB
                 Dim xmlSerializer As New XmlSerializer(GetType(List(Of clsIDOT.ClsIDOT.Data_Key)))
                 Using sw As New StreamWriter(strXmlFileName, False, New System.Text.UTF8Encoding(False))
 
-                    'シリアル化し、XMLファイルに保存する
-                    xmlSerializer.Serialize(sw, mod在庫振替.glstKey_FURI)
+                'シリアル化し、XMLファイルに保存する
+                xmlSerializer.Serialize(sw, mod在庫振替.glstKey_FURI)
                 End Using
                 mod在庫振替.glstKey_FURI.Clear()
 
@@ -253,8 +253,8 @@ Module modToDB
                 Dim xmlSerializer As New XmlSerializer(GetType(List(Of clsTNAT.ClsTNAT.Data_Key)))
                 Using sw As New StreamWriter(strXmlFileName, False, New System.Text.UTF8Encoding(False))
 
-                    'シリアル化し、XMLファイルに保存する
-                    xmlSerializer.Serialize(sw, mod棚卸.glstKey_TANA)
+                'シリアル化し、XMLファイルに保存する
+                xmlSerializer.Serialize(sw, mod棚卸.glstKey_TANA)
                 End Using
                 mod棚卸.glstKey_TANA.Clear()
 
