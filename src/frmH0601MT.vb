@@ -1672,46 +1672,46 @@ SkipSub:
                 While (sr.Peek() <> -1)
                     subToArrayHtFormat("A" & sr.ReadLine, strArray)
                     objRow = gdtbHTdat.NewRow
-                    strKubun = strArray(0)
+                    strKubun = strArray(HtFldNum.区分)
                     objRow("KUBN") = strKubun
-                    objRow("TENPO") = strArray(1)
-                    objRow("HT_NUM") = strArray(2)
+                    objRow("TENPO") = strArray(HtFldNum.店番)
+                    objRow("HT_NUM") = strArray(HtFldNum.号機)
 
                     ' Order rows show characters 3-4, 5-6 and 7-8 of the general field joined by
                     ' "/"; "ABCDEFGH" gives "CD/EF/GH". Transfer rows show the first and second 4
                     ' characters joined by an arrow. Every other class must be numeric for CInt.
                     If strKubun = "20" Then
-                        objRow("HANYOU") = strArray(3).Substring(2, 2) _
-                                            & "/" & strArray(3).Substring(4, 2) _
-                                            & "/" & strArray(3).Substring(6, 2)
+                        objRow("HANYOU") = strArray(HtFldNum.汎用).Substring(2, 2) _
+                                            & "/" & strArray(HtFldNum.汎用).Substring(4, 2) _
+                                            & "/" & strArray(HtFldNum.汎用).Substring(6, 2)
                     ElseIf strKubun = "40" Or strKubun = "41" Then
-                        objRow("HANYOU") = strArray(3).Substring(0, 4) _
-                                            & "→" & strArray(3).Substring(4, 4)
+                        objRow("HANYOU") = strArray(HtFldNum.汎用).Substring(0, 4) _
+                                            & "→" & strArray(HtFldNum.汎用).Substring(4, 4)
                     Else
-                        objRow("HANYOU") = CInt(strArray(3))
+                        objRow("HANYOU") = CInt(strArray(HtFldNum.汎用))
                     End If
 
-                    objRow("JAN") = strArray(4)
-                    objRow("KOSU") = strArray(5)
-                    objRow("YYMMDD") = strArray(6)
-                    objRow("HHMMSS") = strArray(7)
-                    objRow("TANTO") = strArray(8)
-                    objRow("SIIRE") = strArray(9)
-                    objRow("CYOUAI") = strArray(10)
+                    objRow("JAN") = strArray(HtFldNum.商品)
+                    objRow("KOSU") = strArray(HtFldNum.数量)
+                    objRow("YYMMDD") = strArray(HtFldNum.日付)
+                    objRow("HHMMSS") = strArray(HtFldNum.時刻)
+                    objRow("TANTO") = strArray(HtFldNum.担当)
+                    objRow("SIIRE") = strArray(HtFldNum.仕入)
+                    objRow("CYOUAI") = strArray(HtFldNum.帳合)
                     '20170609 ＨＴ入出荷データーは帳合、原価、売価エラーデータ項目なし
                     If gintDataKeta >= 99 AndAlso strKubun = "20" Then
-                        objRow("CYOUAI") = strArray(13).Substring(1, 13)
+                        objRow("CYOUAI") = strArray(HtFldNum.部門FLG).Substring(1, 13)
                     End If
-                    objRow("GENKA") = strArray(11)
-                    objRow("BAIKA") = strArray(12)
+                    objRow("GENKA") = strArray(HtFldNum.原価)
+                    objRow("BAIKA") = strArray(HtFldNum.売価)
                     '20121205 部門FLG追加
-                    If String.IsNullOrEmpty(strArray(13)) Then
+                    If String.IsNullOrEmpty(strArray(HtFldNum.部門FLG)) Then
                         objRow("BUMON_FLG") = ""
                     Else
                         ' Only the first character of the last field is the department flag. A
                         ' value of "1" makes GetSyohnBumonName treat the JAN field as a department
                         ' code.
-                        objRow("BUMON_FLG") = strArray(13).Substring(0, 1)   '部門FLG  Ver660
+                        objRow("BUMON_FLG") = strArray(HtFldNum.部門FLG).Substring(0, 1)   '部門FLG  Ver660
                     End If
 
                     If gintIniMATE = 2 Then
@@ -1728,10 +1728,10 @@ SkipSub:
                         objRow("JAN_NM") = GetSyohnBumonName(strArray)
                     End If
                     '店舗マスター読込み
-                    If strSTEN <> strArray(1) Then
+                    If strSTEN <> strArray(HtFldNum.店番) Then
                         With gobjTENPO
                             .mintKAISYA = gintIni会社
-                            .mintCD = CInt(strArray(1))
+                            .mintCD = CInt(strArray(HtFldNum.店番))
                             If .fncTENPO_Check Then
                                 strTenpo = gobjTENPO.mstrTENPO_Name
                             Else
@@ -1745,11 +1745,11 @@ SkipSub:
                     If strKubun = "21" Or strKubun = "22" Or _
                         strKubun = "50" Or strKubun = "23" Then
                         '仕入先マスター読込み
-                        If String.IsNullOrWhiteSpace(strArray(9)) Then strSIIRE = ""
-                        If (Not String.IsNullOrWhiteSpace(strArray(9))) And strSCode <> strArray(9) Then
+                        If String.IsNullOrWhiteSpace(strArray(HtFldNum.仕入)) Then strSIIRE = ""
+                        If (Not String.IsNullOrWhiteSpace(strArray(HtFldNum.仕入))) And strSCode <> strArray(HtFldNum.仕入) Then
                             With gobjSIIRE
                                 .mintKAISYA = gintIni会社
-                                .mintCD = CInt(strArray(9))
+                                .mintCD = CInt(strArray(HtFldNum.仕入))
                                 If .fncSIIRE_Check() Then strSIIRE = gobjSIIRE.mstrSIIRE_Name Else strSIIRE = "仕入先 未登録"
                             End With
                         End If
@@ -1758,11 +1758,11 @@ SkipSub:
                     End If
 
                     objRow("SIIRE_NM") = strSIIRE
-                    strSTEN = strArray(1)
-                    strSCode = If(strSIIRE = "", "", strArray(9))
+                    strSTEN = strArray(HtFldNum.店番)
+                    strSCode = If(strSIIRE = "", "", strArray(HtFldNum.仕入))
 
                     '20170109 RevNO 5353 不正な仕入価格のデータが混在する場合の改良
-                    If Not gblnUsePriceIn And gintDataKeta >= 86 AndAlso (0 < CDec(strArray(11)) Or 0 < CInt(strArray(12))) Then
+                    If Not gblnUsePriceIn And gintDataKeta >= 86 AndAlso (0 < CDec(strArray(HtFldNum.原価)) Or 0 < CInt(strArray(HtFldNum.売価))) Then
                         gblnUsePriceIn = True
                     End If
 
@@ -1790,10 +1790,10 @@ SkipSub:
 
         Dim strMei As String = ""
         ' Department flag "1" means field 4 holds a department code, not a JAN code.
-        If Not String.IsNullOrEmpty(strRowData(13)) AndAlso strRowData(13).Substring(0, 1) = "1" Then      '部門FLG=1なら部門取得   Ver660
+        If Not String.IsNullOrEmpty(strRowData(HtFldNum.部門FLG)) AndAlso strRowData(HtFldNum.部門FLG).Substring(0, 1) = "1" Then      '部門FLG=1なら部門取得   Ver660
             strMei = "部門 未登録"
             gobjBUMON.mintKaisya = gintIni会社
-            gobjBUMON.mintCd = CInt(strRowData(4))
+            gobjBUMON.mintCd = CInt(strRowData(HtFldNum.商品))
             If gobjBUMON.fncBumon_Check() Then
                 strMei = gobjBUMON.mstrBumon_Name
             End If
@@ -1801,8 +1801,8 @@ SkipSub:
             strMei = "商品 未登録"
             With gobjSYOHN
                 .mintKaisya = gintIni会社
-                .mintTenpo = CInt(strRowData(1))
-                .mlngCd = CLng(strRowData(4))                                               '商品名称取得
+                .mintTenpo = CInt(strRowData(HtFldNum.店番))
+                .mlngCd = CLng(strRowData(HtFldNum.商品))                                               '商品名称取得
             End With
             If gobjSYOHN.fncSyohn_Check_NoDelete() Then
                 strMei = gobjSYOHN.mstrSyohn_Name
@@ -1824,8 +1824,8 @@ SkipSub:
 
         With gobjSYOHN.mudtSYOHN(0)
             .mintKAISYA = gintIni会社
-            .mintTENPO = CInt(strRowData(1))
-            .mlngCD = CLng(strRowData(4))
+            .mintTENPO = CInt(strRowData(HtFldNum.店番))
+            .mlngCD = CLng(strRowData(HtFldNum.商品))
         End With
         blnRcode = gobjSYOHN.fnc商品_get()
         If blnRcode Then
