@@ -361,11 +361,11 @@ Public Class frmH0601MT
 
                 intAns = YRecv()
                 ' Only return codes 0 to 7 have a message in gstrErrMsg.
-                If 0 <= intAns And intAns <= 7 Then lblStatus.Text = gstrErrMsg(intAns)
+                If OK <= intAns And intAns <= EPROTOCOL Then lblStatus.Text = gstrErrMsg(intAns)
 
                 System.Threading.Thread.Sleep(1000)
 
-                If intAns = 0 Then
+                If intAns = OK Then
                     lblStatus.Text = "受信データの整理中・・・"
                     lblStatus.Refresh()
                     subPutLog("受信 正常終了")
@@ -376,7 +376,7 @@ Public Class frmH0601MT
                 lngRcvURIlen = ApendSyori(intAns, "Uri.dat")
                 lngRcvHTlen = ApendSyori(intAns, "Ht.dat")
 
-                If intAns = 0 Then
+                If intAns = OK Then
                     If lngRcvURIlen = 0 And lngRcvHTlen = 0 Then        'データ件数 = 0件
                         ' An empty receive still adds a history row, with " ????" as the store and
                         ' "ﾃﾞｰﾀ無" as the status.
@@ -448,7 +448,7 @@ Public Class frmH0601MT
 
             ' A failed receive (non-zero status) still moves the file to Data_Bak below but
             ' appends nothing to the pending file.
-            If intRcvStatus = 0 And fil.Length <> 0 Then    '正常 And ファイルサイズ不為0
+            If intRcvStatus = OK And fil.Length <> 0 Then    '正常 And ファイルサイズ不為0
                 AppendFile(strSaveFile, strRcvFile)
             End If
 
@@ -1228,7 +1228,7 @@ SkipSub:
                 'ファイル名が　yyMMddHHmiss[-00]Ht.dat　を想定している        'V460
                 '※１クリップでなくtransnetproでは500本～2000本単位での取込なので複数件取込想定
                 gudtRcvInfo.dtmStart = fil.CreationTime
-                lngRcvHTSize = ApendSyori(0, fil.Name)
+                lngRcvHTSize = ApendSyori(OK, fil.Name)
                 If lngRcvHTSize = 0 Then
                     gudtRcvInfo.strStatus = "ﾃﾞｰﾀ無し"
                     ' An empty collected file has no rows to read, so the store is taken from the
@@ -1248,7 +1248,7 @@ SkipSub:
                 ReDim mintCnt(10)
                 mstr店番 = ""
                 gudtRcvInfo.dtmStart = fil.CreationTime
-                lngRcvHTSize = ApendSyori(0, fil.Name)
+                lngRcvHTSize = ApendSyori(OK, fil.Name)
                 If lngRcvHTSize = 0 Then
                     gudtRcvInfo.strStatus = "ﾃﾞｰﾀ無し"
                     mstr店番 = fil.Name.Substring(0, 4)
