@@ -1117,9 +1117,9 @@ SkipSub:
     End Sub
 
     Private Sub btn04_2_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btn04_2.Click
-        Dim T As String = My.Application.Info.DirectoryPath & C_DIR_HANDY & "\HtALL.dat"
+        Dim strFileName As String = My.Application.Info.DirectoryPath & C_DIR_HANDY & "\HtALL.dat"
         lblStatus.Text = String.Empty
-        If System.IO.File.Exists(T) Then
+        If System.IO.File.Exists(strFileName) Then
             Dim sCsvFile As String
             With SaveFileDialog1
                 .Title = "区分93データのＣＳＶファイル作成"
@@ -1646,7 +1646,7 @@ SkipSub:
 
     Private Function fncSetPrintData(ByVal strFileName As String) As Integer
         'Ht.dat をSetする  
-        Dim strCount As Integer
+        Dim intCount As Integer
         Dim objRow As DataRow
         Dim strMsg As String = ""
         Dim strSCode As String
@@ -1656,7 +1656,7 @@ SkipSub:
         Dim strTenpo As String
         Dim strKubun As String = ""
 
-        strCount = 0
+        intCount = 0
         strSTEN = ""
         strSCode = ""
         strTenpo = ""
@@ -1767,21 +1767,21 @@ SkipSub:
                     End If
 
                     gdtbHTdat.Rows.Add(objRow)      '20121129
-                    strCount = strCount + 1
+                    intCount = intCount + 1
                 End While
             End Using
         Catch ex As Exception
 
             ' -1 signals failure to the caller. Rows added before the failing line stay in
             ' gdtbHTdat.
-            strCount = -1
+            intCount = -1
             strMsg = "データ取込みでエラーが発生しました。" & vbCrLf & _
                         "      処理を中止します"
             gobjCommDB.psbログ出力ERR(gstrPGMID, strMsg, Nothing)
             MessageBox.Show(strMsg, "確認", System.Windows.Forms.MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
 
-        Return strCount
+        Return intCount
 
     End Function
 
@@ -1863,12 +1863,12 @@ SkipSub:
         Dim objEnc As System.Text.Encoding
         Dim objXml As XmlSerializer
         Dim udtXml As XmlData
-        Dim intYYMM As Integer
+        Dim intUseCYOUAI As Integer
 
         strFileName = System.Windows.Forms.Application.StartupPath & "\INI\" & C_PROG_ID
         objEnc = System.Text.Encoding.GetEncoding("Shift_JIS")
         objXml = New XmlSerializer(GetType(XmlData))
-        intYYMM = 0
+        intUseCYOUAI = 0
 
         '読込み
         Try
@@ -1882,7 +1882,7 @@ SkipSub:
             ' other failure, including a list with one item, gives -2.
             s = Split(udtXml.Xml帳合先, ",")
 
-            intYYMM = s(1)
+            intUseCYOUAI = s(1)
 
         Catch ex As System.IO.FileNotFoundException
 
@@ -1894,7 +1894,7 @@ SkipSub:
 
         End Try
 
-        Return intYYMM
+        Return intUseCYOUAI
 
 
     End Function
