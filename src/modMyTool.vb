@@ -146,7 +146,6 @@ Module modMyTool
     ''' </summary>
     Public Function fncCheckPrinter(ByVal strMyPrinter As String) As String
         Dim strBuff As String = ""
-        Dim strnow As String
         Dim blnIniPrinterExist As Boolean = False
 
         Dim csPrinter As Printing.PrinterSettings
@@ -163,8 +162,7 @@ Module modMyTool
             End If
 
             If StrPrinter = strMyPrinter Then
-                strnow = strMyPrinter
-                Return strnow
+                Return strMyPrinter
             End If
         Next
 
@@ -222,7 +220,6 @@ Module modMyTool
     ''' 1234. Any other non-numeric text, or a value outside the Integer range, makes CInt throw.
     ''' </summary>
     Public Function fncCheck_CInt(ByVal strValue As String) As Integer
-        Dim intInt As Integer
 
         If Trim(strValue) = "" Then
             Return 0
@@ -231,8 +228,7 @@ Module modMyTool
             strMyvalue = Replace(strMyvalue, "/", "")
             strMyvalue = Replace(strMyvalue, ":", "")
 
-            intInt = CInt(strMyvalue)
-            Return intInt
+            Return CInt(strMyvalue)
         End If
     End Function
 
@@ -240,7 +236,6 @@ Module modMyTool
     ''' Same rules as fncCheck_CInt, with a Long result.
     ''' </summary>
     Public Function fncCheck_CLng(ByVal strValue As String) As Long
-        Dim lngLng As Long
 
         If Trim(strValue) = "" Then
             Return 0
@@ -249,8 +244,7 @@ Module modMyTool
             strMyvalue = Replace(strMyvalue, "/", "")
             strMyvalue = Replace(strMyvalue, ":", "")
 
-            lngLng = CLng(strMyvalue)
-            Return lngLng
+            Return CLng(strMyvalue)
         End If
     End Function
 

@@ -80,9 +80,7 @@ Module modSK_Tool
     ''' </summary>
     Public Function fncGetBumonNMForTag(ByVal intBUMON As Integer, ByVal intKIKAKMEISAI As Integer) As String
 
-        Dim strBUMON_NM As String = ""
-
-        Return strBUMON_NM
+        Return ""
 
     End Function
 
