@@ -574,64 +574,64 @@ Public Class frmToDB
 
         ' 10 and 11 count as the same kind, so switching between them alone does not split a 棚卸
         ' slip.
-        If strRowData(0) <> gstrSyoriKBN Then
+        If strRowData(HtFldNum.区分) <> gstrSyoriKBN Then
             '棚卸の10と11の切替は同一として扱う
-            If strRowData(0) = "10" AndAlso gstrSyoriKBN = "11" Then
+            If strRowData(HtFldNum.区分) = "10" AndAlso gstrSyoriKBN = "11" Then
 
-            ElseIf strRowData(0) = "11" AndAlso gstrSyoriKBN = "10" Then
+            ElseIf strRowData(HtFldNum.区分) = "11" AndAlso gstrSyoriKBN = "10" Then
 
             Else
                 ret = True
             End If
         End If
 
-        If strRowData(1) <> gstrTenNO Then
+        If strRowData(HtFldNum.店番) <> gstrTenNO Then
             ret = True
         End If
 
-        If strRowData(2) <> gstrHTNum Then
+        If strRowData(HtFldNum.号機) <> gstrHTNum Then
             ret = True
         End If
 
-        If strRowData(3) <> gstrHanyou Then
+        If strRowData(HtFldNum.汎用) <> gstrHanyou Then
             ret = True
         End If
 
-        If strRowData(6) <> gstrNOW_Date Then
+        If strRowData(HtFldNum.日付) <> gstrNOW_Date Then
             ret = True
         End If
 
-        If strRowData(8) <> gstrTantou Then
+        If strRowData(HtFldNum.担当) <> gstrTantou Then
             ret = True
         End If
 
         ' Supplier and 帳合 only split slips for kinds 20-23 and 50-53. A kind that is not numeric
         ' counts as 0 here and is rejected later by fncCheckNumeric.
-        Select Case If(IsNumeric(strRowData(0)), CInt(strRowData(0)), 0)
+        Select Case If(IsNumeric(strRowData(HtFldNum.区分)), CInt(strRowData(HtFldNum.区分)), 0)
             Case 20 To 23, 50 To 53     '仕入返品の伝票内で親小が異なったら
-                If strRowData(10) <> gstrCyouai Then
+                If strRowData(HtFldNum.帳合) <> gstrCyouai Then
                     ret = True
                 End If
-                If strRowData(9) <> gstrSiire Then
+                If strRowData(HtFldNum.仕入) <> gstrSiire Then
                     ret = True
                 End If
 
         End Select
 
-        gstrSyoriKBN = strRowData(0)
+        gstrSyoriKBN = strRowData(HtFldNum.区分)
 
-        gstrTenNO = strRowData(1)
+        gstrTenNO = strRowData(HtFldNum.店番)
 
-        gstrHTNum = strRowData(2)
+        gstrHTNum = strRowData(HtFldNum.号機)
 
-        gstrHanyou = strRowData(3)
+        gstrHanyou = strRowData(HtFldNum.汎用)
 
-        gstrNOW_Date = strRowData(6)
+        gstrNOW_Date = strRowData(HtFldNum.日付)
 
-        gstrTantou = strRowData(8)
+        gstrTantou = strRowData(HtFldNum.担当)
 
-        gstrCyouai = strRowData(10)
-        gstrSiire = strRowData(9)
+        gstrCyouai = strRowData(HtFldNum.帳合)
+        gstrSiire = strRowData(HtFldNum.仕入)
 
         Return ret
     End Function
@@ -676,7 +676,7 @@ Public Class frmToDB
 
     Private Sub subCheckDbInsert(ByVal strRowData() As String)
         Dim blnRet As Boolean
-        Dim strKBN As String = strRowData(0)
+        Dim strKBN As String = strRowData(HtFldNum.区分)
 
         '直前に完了した伝票のインサートを行う
         If fncCheckChange(strRowData) = True Then
@@ -685,7 +685,7 @@ Public Class frmToDB
 
         '仕入伝票が替わったか、行数が上限に達した場合
         If 0 < mint仕入Count AndAlso (strKBN = "21" Or strKBN = "22" Or strKBN = "23") _
-                AndAlso (Not (CInt(strRowData(3)) = mint前回仕入伝票) Or gintMax仕入行番号 <= mint仕入Count) Then
+                AndAlso (Not (CInt(strRowData(HtFldNum.汎用)) = mint前回仕入伝票) Or gintMax仕入行番号 <= mint仕入Count) Then
             If gintIniMATE = 1 Then
                 blnRet = fnc仕入_1伝票_Insert()
             Else
@@ -696,7 +696,7 @@ Public Class frmToDB
 
         '返品伝票が替わったか、行数が上限に達した場合
         If 0 < mint返品Count AndAlso (strKBN = "50" Or strKBN = "53") _
-                AndAlso (Not (CInt(strRowData(3)) = mint前回返品伝票) Or gintMax仕入行番号 <= mint返品Count) Then
+                AndAlso (Not (CInt(strRowData(HtFldNum.汎用)) = mint前回返品伝票) Or gintMax仕入行番号 <= mint返品Count) Then
             If gintIniMATE = 1 Then
                 blnRet = fnc返品_1伝票_Insert()
             Else
@@ -726,7 +726,7 @@ Public Class frmToDB
 
         '入出荷伝票が替わったか、行数が100に達した場合
         If 0 < mint入出荷Count AndAlso (strKBN = "81" Or strKBN = "82") _
-                AndAlso (Not (CInt(strRowData(3)) = mint前回入出荷伝票) Or 100 <= mint入出荷Count) Then
+                AndAlso (Not (CInt(strRowData(HtFldNum.汎用)) = mint前回入出荷伝票) Or 100 <= mint入出荷Count) Then
             blnRet = fnc入出荷_1伝票_Insert()
             mint入出荷Count = 0
         End If
@@ -770,10 +770,10 @@ Public Class frmToDB
             ' The six-digit creation date in field 6 gets "20" in front to form the yyyyMMdd
             ' value. It stays in gintPC処理日 for the rest of the file, including the history entry
             ' written in ExecuteToDB.
-            gintPC処理日 = CInt("20" & strRowData(6))   '処理日をデータから入手
+            gintPC処理日 = CInt("20" & strRowData(HtFldNum.日付))   '処理日をデータから入手
         End If
 
-        strKBN = strRowData(0)
+        strKBN = strRowData(HtFldNum.区分)
         intSyohnFlg = 0
         intHaveFlg = 0
 
@@ -781,18 +781,18 @@ Public Class frmToDB
             ' For 40 and 41, field 3 holds two four-digit store numbers, source then destination.
             ' For example, 01230456 moves stock from store 0123 to store 0456. The source store is
             ' checked here.
-            intWk出庫店番 = CInt(strRowData(3).Substring(0, 4))
+            intWk出庫店番 = CInt(strRowData(HtFldNum.汎用).Substring(0, 4))
         Else
-            intWk出庫店番 = CInt(strRowData(1))
+            intWk出庫店番 = CInt(strRowData(HtFldNum.店番))
         End If
 
         Dim strWk店舗名称 As String = fncGetNM_MyTable(gdtbTENPO, intWk出庫店番)
 
         If strWk店舗名称 = "未登録" Then       '店マスター未登録エラーはその後の処理を中止しない
             If strKBN = "40" Or strKBN = "41" Then
-                strMsg = strMsg & "　／出庫店舗 未登録 " & strRowData(3).Substring(0, 4)
+                strMsg = strMsg & "　／出庫店舗 未登録 " & strRowData(HtFldNum.汎用).Substring(0, 4)
             Else
-                strMsg = strMsg & "　／店舗未登録" & strRowData(1)
+                strMsg = strMsg & "　／店舗未登録" & strRowData(HtFldNum.店番)
             End If
 
             Call subAppendErrFile(strRowData, strMsg, " ", " ")
@@ -807,7 +807,7 @@ Public Class frmToDB
 
         ' 81 and 82 skip the product lookup and always return 0, so such rows are never marked E.
         If strKBN = "81" Or strKBN = "82" Then  '入荷･出荷
-            mint前回入出荷伝票 = CInt(strRowData(3))
+            mint前回入出荷伝票 = CInt(strRowData(HtFldNum.汎用))
             intReturn = fncAdd入出荷(strRowData)
             mint入出荷Count += 1
             Return 0
@@ -833,16 +833,16 @@ Public Class frmToDB
 
         'HT単品は常に提供された商品付加情報を使用
         'strRowData(13)は売上データの商品付加情報
-        blnUriageDataKOtaba = gintDataKeta >= 99 AndAlso strRowData(13).Substring(1, 13) <> Space(13)
+        blnUriageDataKOtaba = gintDataKeta >= 99 AndAlso strRowData(HtFldNum.部門FLG).Substring(1, 13) <> Space(13)
 
         lngBaraCD = 0
         intWk部門 = -1
         ' Only when field 4 starts with the gint部門変換V1 digits is the code converted. The bara code
         ' replaces field 4 for the lookups, and the department from field 13 replaces the
         ' product's department further down.
-        If blnUriageDataKOtaba AndAlso strRowData(4).Substring(0, 2) = gint部門変換V1.ToString() Then
-            lngBaraCD = ConvertJan(strRowData(4))
-            intWk部門 = ConvertBumon(strRowData(13).Substring(3, 4))
+        If blnUriageDataKOtaba AndAlso strRowData(HtFldNum.商品).Substring(0, 2) = gint部門変換V1.ToString() Then
+            lngBaraCD = ConvertJan(strRowData(HtFldNum.商品))
+            intWk部門 = ConvertBumon(strRowData(HtFldNum.部門FLG).Substring(3, 4))
         End If
 
         Dim lngJanCD As Long
@@ -854,9 +854,9 @@ Public Class frmToDB
             With gobjHACY
                 .mudtKey.intTENPO = intWk出庫店番
                 .mudtKey.intKUBN = 1
-                .mudtKey.intSIIRE = CInt(strRowData(9))
+                .mudtKey.intSIIRE = CInt(strRowData(HtFldNum.仕入))
             End With
-            lngJanCD = CLng(strRowData(4))
+            lngJanCD = CLng(strRowData(HtFldNum.商品))
             If lngBaraCD > 0 Then
                 lngJanCD = lngBaraCD
             End If
@@ -881,15 +881,15 @@ Public Class frmToDB
             ' Department entry instead of product lookup applies when field 13 starts with "1", or
             ' for HT single-item data with gint2段Type 1 or 2. String.IsNullOrEmpty guards the
             ' Substring.
-            If (String.IsNullOrEmpty(strRowData(13)) = False AndAlso strRowData(13).Substring(0, 1) = "1") Or _
+            If (String.IsNullOrEmpty(strRowData(HtFldNum.部門FLG)) = False AndAlso strRowData(HtFldNum.部門FLG).Substring(0, 1) = "1") Or _
                (blnUriageDataKOtaba And gint2段Type > 0 And gint2段Type < 3) Then
                 '　発注が1段式、返品、仕入（1段式で発注した物）
                 ReDim gobjBUMON.mudtBUMON(0)
                 gobjBUMON.mudtBUMON(0).mintKAISYA = gintIni会社
                 If blnUriageDataKOtaba Then
-                    gobjBUMON.mudtBUMON(0).mintCD = CInt(strRowData(13).Substring(3, 4))  'HT単品用
+                    gobjBUMON.mudtBUMON(0).mintCD = CInt(strRowData(HtFldNum.部門FLG).Substring(3, 4))  'HT単品用
                 Else
-                    gobjBUMON.mudtBUMON(0).mintCD = CInt(strRowData(4))
+                    gobjBUMON.mudtBUMON(0).mintCD = CInt(strRowData(HtFldNum.商品))
                 End If
 
                 blnRet = gobjBUMON.fnc部門_get()
@@ -904,11 +904,11 @@ Public Class frmToDB
                         ' field 4. Type 2 reads the supplier from 2-5 and the cost from 6-11. With
                         ' any other type the cost stays 0 and the supplier is not set.
                         If gint2段Type = 1 Then
-                            .mintSIIRE = CInt(strRowData(4).Substring(8, 4))
-                            dec仕入高 = CDec(strRowData(4).Substring(2, 6))
+                            .mintSIIRE = CInt(strRowData(HtFldNum.商品).Substring(8, 4))
+                            dec仕入高 = CDec(strRowData(HtFldNum.商品).Substring(2, 6))
                         ElseIf gint2段Type = 2 Then
-                            .mintSIIRE = CInt(strRowData(4).Substring(2, 4))
-                            dec仕入高 = CDec(strRowData(4).Substring(6, 6))
+                            .mintSIIRE = CInt(strRowData(HtFldNum.商品).Substring(2, 4))
+                            dec仕入高 = CDec(strRowData(HtFldNum.商品).Substring(6, 6))
 
                         End If
                         If .mintSIRTAX = 2 Then         '売上データを取得する時点で、必要な場合分割されているはずであり端数処理はしない
@@ -944,7 +944,7 @@ Public Class frmToDB
                 With gobjSYOHN.mudtSYOHN(0)
                     .mintKAISYA = gintIni会社
                     .mintTENPO = intWk出庫店番
-                    .mlngCD = CLng(strRowData(4))
+                    .mlngCD = CLng(strRowData(HtFldNum.商品))
                     If lngBaraCD > 0 Then
                         .mlngCD = lngBaraCD
                     End If
@@ -1066,7 +1066,7 @@ Public Class frmToDB
 
                 End If
                 ' Kept so subCheckDbInsert can see when the next row starts a new slip.
-                mint前回仕入伝票 = CInt(strRowData(3))
+                mint前回仕入伝票 = CInt(strRowData(HtFldNum.汎用))
 
                 If gintIniMATE = 1 Then
                     intReturn = fncAdd仕入明細(strRowData, gobjSYOHN.mudtSYOHN(0), intHaveFlg)
@@ -1117,7 +1117,7 @@ Public Class frmToDB
                     End If
                     mint前回返品先 = gobjSYOHN.mudtSYOHN(0).mintSIIRE
                 End If
-                mint前回返品伝票 = CInt(strRowData(3))
+                mint前回返品伝票 = CInt(strRowData(HtFldNum.汎用))
 
                 If gintIniMATE = 1 Then
                     intReturn = fncAdd返品明細(strRowData, gobjSYOHN.mudtSYOHN(0), intHaveFlg)
@@ -1147,10 +1147,10 @@ Public Class frmToDB
 
             Case "40", "41"             '出荷、入荷は移動汎用番号 0000-4444 で、分解
 
-                strWk店舗名称 = fncGetNM_MyTable(gdtbTENPO, CInt(strRowData(3).Substring(4, 4)))
+                strWk店舗名称 = fncGetNM_MyTable(gdtbTENPO, CInt(strRowData(HtFldNum.汎用).Substring(4, 4)))
                 If strWk店舗名称 = "未登録" Then
                     If intHaveFlg = 0 Then
-                        subAppendErrFile(strRowData, "　／入庫店舗 未登録 " & strRowData(3).Substring(4, 4), " ", " ")
+                        subAppendErrFile(strRowData, "　／入庫店舗 未登録 " & strRowData(HtFldNum.汎用).Substring(4, 4), " ", " ")
                         mint内容不正件数 += 1
                     End If
                     If gblnErrOK = True Then
@@ -1160,7 +1160,7 @@ Public Class frmToDB
                     End If
                 End If
 
-                If strRowData(3).Substring(0, 4) = strRowData(3).Substring(4, 4) Then
+                If strRowData(HtFldNum.汎用).Substring(0, 4) = strRowData(HtFldNum.汎用).Substring(4, 4) Then
                     If intHaveFlg = 0 Then
                         subAppendErrFile(strRowData, "　／移動店舗番号 同一", strWk店舗名称, " ")
                         mint内容不正件数 += 1
@@ -1512,40 +1512,40 @@ Public Class frmToDB
 
 
                         drowWork = dtbSort.NewRow
-                        If strRowData(0) = "11" Then
+                        If strRowData(HtFldNum.区分) = "11" Then
                             '部門間棚卸は処理単位で集約できないように12区分まで点数があって１００件を超える場合もある
                             '全て「10」にして１行の突合を行う、区分が異なっていても在庫数は集約できる
-                            strRowData(0) = "10"
+                            strRowData(HtFldNum.区分) = "10"
                         End If
                         drowWork("FLAG") = strFlag
-                        drowWork("KUBN") = strRowData(0)
-                        drowWork("TENPO") = strRowData(1)
-                        drowWork("HT_NUM") = strRowData(2)
-                        drowWork("HANYOU") = strRowData(3)
-                        drowWork("JAN") = strRowData(4)
-                        drowWork("KOSU") = strRowData(5)
-                        drowWork("YYMMDD") = strRowData(6)
-                        drowWork("HHMMSS") = strRowData(7)
-                        drowWork("TANTO") = strRowData(8)
+                        drowWork("KUBN") = strRowData(HtFldNum.区分)
+                        drowWork("TENPO") = strRowData(HtFldNum.店番)
+                        drowWork("HT_NUM") = strRowData(HtFldNum.号機)
+                        drowWork("HANYOU") = strRowData(HtFldNum.汎用)
+                        drowWork("JAN") = strRowData(HtFldNum.商品)
+                        drowWork("KOSU") = strRowData(HtFldNum.数量)
+                        drowWork("YYMMDD") = strRowData(HtFldNum.日付)
+                        drowWork("HHMMSS") = strRowData(HtFldNum.時刻)
+                        drowWork("TANTO") = strRowData(HtFldNum.担当)
                         drowWork("SIIRE") = ""
                         drowWork("CYOUAI") = ""
                         drowWork("GENKA") = ""
                         drowWork("BAIKA") = ""
                         drowWork("BUMON_FLG") = ""
-                        If String.IsNullOrWhiteSpace(strRowData(9)) = False Then
-                            drowWork("SIIRE") = strRowData(9)
+                        If String.IsNullOrWhiteSpace(strRowData(HtFldNum.仕入)) = False Then
+                            drowWork("SIIRE") = strRowData(HtFldNum.仕入)
                         End If
-                        If String.IsNullOrWhiteSpace(strRowData(10)) = False Then
-                            drowWork("CYOUAI") = strRowData(10)
+                        If String.IsNullOrWhiteSpace(strRowData(HtFldNum.帳合)) = False Then
+                            drowWork("CYOUAI") = strRowData(HtFldNum.帳合)
                         End If
-                        If String.IsNullOrWhiteSpace(strRowData(11)) = False Then
-                            drowWork("GENKA") = strRowData(11)
+                        If String.IsNullOrWhiteSpace(strRowData(HtFldNum.原価)) = False Then
+                            drowWork("GENKA") = strRowData(HtFldNum.原価)
                         End If
-                        If String.IsNullOrWhiteSpace(strRowData(12)) = False Then
-                            drowWork("BAIKA") = strRowData(12)
+                        If String.IsNullOrWhiteSpace(strRowData(HtFldNum.売価)) = False Then
+                            drowWork("BAIKA") = strRowData(HtFldNum.売価)
                         End If
-                        If String.IsNullOrWhiteSpace(strRowData(13)) = False Then
-                            drowWork("BUMON_FLG") = strRowData(13)
+                        If String.IsNullOrWhiteSpace(strRowData(HtFldNum.部門FLG)) = False Then
+                            drowWork("BUMON_FLG") = strRowData(HtFldNum.部門FLG)
                         End If
                         intCnt += 1
                         ' Non-packable rows keep their read order through this counter, while

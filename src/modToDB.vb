@@ -63,48 +63,48 @@ Module modToDB
         If fncCheckNumeric = "" Then
             ' Unlike the other fields, field 0 is required, because an empty value fails
             ' IsNumeric.
-            If Not IsNumeric(strRowData(0)) Then
-                fncCheckNumeric = "区分コードが数値でない " & strRowData(0)
+            If Not IsNumeric(strRowData(HtFldNum.区分)) Then
+                fncCheckNumeric = "区分コードが数値でない " & strRowData(HtFldNum.区分)
             End If
         End If
 
         If fncCheckNumeric = "" Then
-            If Not String.IsNullOrEmpty(strRowData(1)) Then
-                If Not IsNumeric(strRowData(1)) Then
-                    fncCheckNumeric = "店番コードが数値でない " & strRowData(1)
+            If Not String.IsNullOrEmpty(strRowData(HtFldNum.店番)) Then
+                If Not IsNumeric(strRowData(HtFldNum.店番)) Then
+                    fncCheckNumeric = "店番コードが数値でない " & strRowData(HtFldNum.店番)
                 End If
             End If
         End If
 
         If fncCheckNumeric = "" Then
-            If Not String.IsNullOrEmpty(strRowData(2)) Then
-                If Not IsNumeric(strRowData(2)) Then
-                    fncCheckNumeric = "号機番号が数値でない " & strRowData(2)
+            If Not String.IsNullOrEmpty(strRowData(HtFldNum.号機)) Then
+                If Not IsNumeric(strRowData(HtFldNum.号機)) Then
+                    fncCheckNumeric = "号機番号が数値でない " & strRowData(HtFldNum.号機)
                 End If
             End If
         End If
 
         If fncCheckNumeric = "" Then
-            If Not String.IsNullOrEmpty(strRowData(3)) Then
-                If Not IsNumeric(strRowData(3)) Then
-                    fncCheckNumeric = "汎用コードが数値でない " & strRowData(3)
+            If Not String.IsNullOrEmpty(strRowData(HtFldNum.汎用)) Then
+                If Not IsNumeric(strRowData(HtFldNum.汎用)) Then
+                    fncCheckNumeric = "汎用コードが数値でない " & strRowData(HtFldNum.汎用)
                 End If
             End If
         End If
 
         If fncCheckNumeric = "" Then
-            If Not String.IsNullOrEmpty(strRowData(4)) Then
-                If Not IsNumeric(strRowData(4)) Then
-                    fncCheckNumeric = "商品コードが数値でない " & strRowData(4)
+            If Not String.IsNullOrEmpty(strRowData(HtFldNum.商品)) Then
+                If Not IsNumeric(strRowData(HtFldNum.商品)) Then
+                    fncCheckNumeric = "商品コードが数値でない " & strRowData(HtFldNum.商品)
                 End If
             End If
         End If
 
         ' A leading minus sign passes IsNumeric, so negative quantities are accepted.
         If fncCheckNumeric = "" Then
-            If Not String.IsNullOrEmpty(strRowData(5)) Then
-                If Not IsNumeric(strRowData(5)) Then '赤伝のため"-"1字が入る
-                    fncCheckNumeric = "数量が数値でない " & strRowData(5)
+            If Not String.IsNullOrEmpty(strRowData(HtFldNum.数量)) Then
+                If Not IsNumeric(strRowData(HtFldNum.数量)) Then '赤伝のため"-"1字が入る
+                    fncCheckNumeric = "数量が数値でない " & strRowData(HtFldNum.数量)
                 End If
             End If
         End If
@@ -112,34 +112,34 @@ Module modToDB
         Dim strDate As String
         ' Field 6 is read as yyMMdd and becomes "20yy/MM/dd". Fewer than 4 characters give "",
         ' which fails IsDate.
-        strDate = If(Len(strRowData(6)) < 4, "", "20" & strRowData(6).Insert(2, "/").Insert(5, "/"))
+        strDate = If(Len(strRowData(HtFldNum.日付)) < 4, "", "20" & strRowData(HtFldNum.日付).Insert(2, "/").Insert(5, "/"))
 
         If fncCheckNumeric = "" Then
             If Not IsDate(strDate) Then
-                fncCheckNumeric = "日付の値が不正 " & strRowData(6)
+                fncCheckNumeric = "日付の値が不正 " & strRowData(HtFldNum.日付)
             End If
         End If
 
         If fncCheckNumeric = "" Then
-            If Not String.IsNullOrEmpty(strRowData(7)) Then
-                If Not IsNumeric(strRowData(7)) Then
-                    fncCheckNumeric = "時刻が数値でない " & strRowData(7)
+            If Not String.IsNullOrEmpty(strRowData(HtFldNum.時刻)) Then
+                If Not IsNumeric(strRowData(HtFldNum.時刻)) Then
+                    fncCheckNumeric = "時刻が数値でない " & strRowData(HtFldNum.時刻)
                 End If
             End If
         End If
         If fncCheckNumeric = "" Then
-            If Not String.IsNullOrEmpty(strRowData(8)) Then
-                If Not IsNumeric(strRowData(8)) Then
-                    fncCheckNumeric = "担当者コードが数値でない " & strRowData(8)
+            If Not String.IsNullOrEmpty(strRowData(HtFldNum.担当)) Then
+                If Not IsNumeric(strRowData(HtFldNum.担当)) Then
+                    fncCheckNumeric = "担当者コードが数値でない " & strRowData(HtFldNum.担当)
                 End If
             End If
         End If
         If fncCheckNumeric = "" Then
             ' An all-blank supplier code is accepted here. The other optional fields only skip
             ' empty strings.
-            If Not String.IsNullOrWhiteSpace(strRowData(9)) Then
-                If Not IsNumeric(strRowData(9)) Then
-                    fncCheckNumeric = "仕入先コードが数値でない " & strRowData(9)
+            If Not String.IsNullOrWhiteSpace(strRowData(HtFldNum.仕入)) Then
+                If Not IsNumeric(strRowData(HtFldNum.仕入)) Then
+                    fncCheckNumeric = "仕入先コードが数値でない " & strRowData(HtFldNum.仕入)
                 End If
             End If
         End If
