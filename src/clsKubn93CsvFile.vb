@@ -48,10 +48,10 @@ Public Class clsKubn93CsvFile
 
                     subToArrayHtFormat(reader.ReadLine(), str)
 
-                    If str(0).CompareTo("93") = 0 Then
+                    If str(HtFldNum.区分).CompareTo("93") = 0 Then
                         ' A product code that is not numeric throws, and the catch below fails the
                         ' whole file.
-                        cd = CType(str(4), Long)
+                        cd = CType(str(HtFldNum.商品), Long)
                         data = New clsKubn93CsvData(gintSTART_Date, gintIni店舗, cd, gobjCommDB)
                         kubn93List.Add(data.ToString())
                     End If
@@ -101,7 +101,7 @@ Public Class clsKubn93CsvFile
 
                     subToArrayHtFormat(reader.ReadLine(), str)
 
-                    If str(0).CompareTo("93") = 0 Then
+                    If str(HtFldNum.区分).CompareTo("93") = 0 Then
                         Return True
                     End If
 
