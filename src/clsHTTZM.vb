@@ -155,7 +155,7 @@ Public Class clsHTTZM
             drdTemp.Dispose()
         End If
 
-        Return CType(glstData.Count, Integer)
+        Return glstData.Count
 
     End Function
 
@@ -199,7 +199,7 @@ Public Class clsHTTZM
             drdTemp.Dispose()
         End If
 
-        Return CType(glstData.Count, Integer)
+        Return glstData.Count
 
 
     End Function
@@ -308,7 +308,6 @@ Public Class clsHTTZM
     Public Function UpDate_KOSI(ByVal udtKey As Data_Key, ByVal intKUBN As Integer, _
                                 Optional ByVal oraTransaction As OracleTransaction = Nothing) As Integer
         Dim strSQL As New StringBuilder
-        Dim intRtn As Integer = 0
 
         ' Sets KOSI to 1 on every line matching the key and KUBN, which drops those lines out of
         ' all three reads, since they only select KOSI = 0.
@@ -321,8 +320,7 @@ Public Class clsHTTZM
         Call strSQL.AppendLine("   and KUBN = " & intKUBN)
 
         ' With no transaction passed, the update runs outside any transaction.
-        intRtn = Write(strSQL.ToString, oraTransaction)
-        Return intRtn
+        Return Write(strSQL.ToString, oraTransaction)
 
     End Function
 

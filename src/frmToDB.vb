@@ -545,11 +545,7 @@ Public Class frmToDB
         ' Sends the last slip of the file, which has no following row to trigger its insert.
         Call subCheckInsert()
         Finally
-        Dim intFiles(0) As Integer
-
-        intFiles(0) = gintFileNum
-
-        FileClose(intFiles)
+        FileClose(gintFileNum)
         End Try
         Return strRtn
 
