@@ -132,27 +132,27 @@ GetCheck:
         'ＳＯＨ か ＳＴＸ を受信した場合
         'SOH:01
         'STX:02
-        If b0 = 1 Then
+        If b0 = SOH Then
             mintBlockLen = 128
             '128ｂｙｔｅ長の場合
             GoTo GetNext
-        ElseIf b0 = 2 Then
+        ElseIf b0 = STX Then
             mintBlockLen = 1024
             '1024ｂｙｔｅ長の場合
             GoTo GetNext
-        ElseIf b0 = 24 Then
+        ElseIf b0 = CAN Then
             '取消(CAN)の場合
             '連続で2回以上受信する
             b0 = ReadLineX(gintLineTimeout)
             ' A single CAN is ignored, and the next byte is checked again as a header.
-            If b0 = 24 Then
+            If b0 = CAN Then
                 Return -4
             End If
             GoTo GetCheck
-        ElseIf b0 = 4 Then
+        ElseIf b0 = EOT Then
             '受信終了(EOT)
-            Return -10
-        ElseIf b0 = -2 Or b0 = -5 Then
+            Return WCEOT
+        ElseIf b0 = TIMEOUT Or b0 = USERABORT Then
             'タイムアウト・ETX受信の場合
             Return b0
         Else
@@ -174,7 +174,7 @@ GetNext:
         'ブロック番号が合ってない場合
         If b1 <> (b2 Xor &HFF) Then
             ' The second byte is the complement of the first, so block 3 must be followed by 252.
-            Return -1
+            Return RS_ERROR
         End If
 
         For i = 0 To mintBlockLen - 1
@@ -203,7 +203,7 @@ GetNext:
         'CRCが合ってない場合
 
         If crc <> 0 Then
-            Return -1
+            Return RS_ERROR
         End If
 
         Return b1                           'ブロック番号を返す
@@ -226,7 +226,7 @@ GetNext:
 
         IncBlk = 0 '       ブロック番号初期化
         retblk = 0
-        c = &H43 '           文字をC（ASC?）にする
+        c = WANTCRC '           文字をC（ASC?）にする
         retry = 0 '         リトレーカウント初期化
         maxtime = mintRecvTimeout
         mintReceivedSize = 0
@@ -242,36 +242,36 @@ GetNext:
             '----------------------------------------
             Select Case retblk
 
-                Case -10       '受信終了(EOT)
+                Case WCEOT       '受信終了(EOT)
                     If (closeit()) Then
-                        RcvMain = 6
+                        RcvMain = EFILEIO
                     Else
-                        SendLine(6)
-                        RcvMain = 0
+                        SendLine(ACK)
+                        RcvMain = OK
                     End If
                     Exit Function
                 ' VB Select does not fall through. A bad block leaves retry unchanged; only
                 ' timeouts count toward the limit.
-                Case -1                                 'ブロック番号・CRCエラー
+                Case RS_ERROR                                 'ブロック番号・CRCエラー
                     If 0 < mintReceivedSize Then
-                        c = 21
+                        c = NAK
                     End If
-                Case -2                                 'タイムアウト
+                Case TIMEOUT                                 'タイムアウト
                     retry = retry + 1
                     If 0 < mintReceivedSize Then
-                        c = 21
+                        c = NAK
                     End If
                 Case -4
-                    RcvMain = 2                                     '中断が押された
+                    RcvMain = EGOTCANCEL                                     '中断が押された
                     Exit Function
-                Case -5
-                    RcvMain = 1
+                Case USERABORT
+                    RcvMain = EUSERABORT
                     Exit Function                         'ETX(Ctrl-C)が押された場合
                 Case Else
                     ' Block numbers wrap at 256, so after 255 the next expected block is 0. A
                     ' repeat of the last block is acknowledged again without being written.
                     retry = 0
-                    c = 6
+                    c = ACK
                     '増分したブロック番号が一致する場合
                     If retblk = ((IncBlk + 1) And &HFF) Then
                         IncBlk = (IncBlk + 1 And &HFF) '一致すればブロック番号を増分する
@@ -291,7 +291,7 @@ GetNext:
                         '増分していなければブロック番号をチェックする
 
                         'ブロック番号が一致しない場合
-                        Return 7                             'ブロック番号のエラー
+                        Return EPROTOCOL                             'ブロック番号のエラー
                     Else
                         '前回と同じ場合
                     End If
@@ -301,7 +301,7 @@ GetNext:
 
         Loop
 
-        RcvMain = 5
+        RcvMain = ERETRYMAX
 
         Exit Function
 
@@ -315,7 +315,7 @@ GetNext:
 
         Dim retry As Integer
         Dim c As Short
-        c = &H43 '           文字をC（ASC?）にする
+        c = WANTCRC '           文字をC（ASC?）にする
 
         For retry = 0 To 9                             '規定回数のエラーまで
             frmH0601MT.lblStatus.Text = String.Format("受信待機中・・・  {0,2} 回目／ {1}       ハンディーをセットして下さい", StrConv((retry + 1).ToString, VbStrConv.Wide), 10)
@@ -324,26 +324,26 @@ GetNext:
             Select Case getblock(mintRecvTimeout)
 
                 Case 0                                          '条件成立
-                    SendLine(6)
-                    RcvFileInfoBlock = 0
+                    SendLine(ACK)
+                    RcvFileInfoBlock = OK
                     Exit Function
 
-                Case -10                                '受信終了(EOT)
-                    SendLine(6)
+                Case WCEOT                                '受信終了(EOT)
+                    SendLine(ACK)
                     ' After acknowledging a stray EOT, one more byte is read and dropped.
                     Call ReadLineX(gintLineTimeout)
 
                 Case -4
-                    RcvFileInfoBlock = 2                                     '中断が押された
+                    RcvFileInfoBlock = EGOTCANCEL                                     '中断が押された
                     Exit Function
 
-                Case -5
-                    RcvFileInfoBlock = 1                             'ETX(Ctrl-C)が押された場合
+                Case USERABORT
+                    RcvFileInfoBlock = EUSERABORT                             'ETX(Ctrl-C)が押された場合
                     Exit Function
             End Select
         Next
 
-        RcvFileInfoBlock = 5
+        RcvFileInfoBlock = ERETRYMAX
 
         Exit Function
 
@@ -376,21 +376,21 @@ GetNext:
             gudtRcvInfo.dtmStart = Now
 
             If openit(gbytBlockBuffer) Then    'ファイルオープン失敗
-                RcvStart = 6
+                RcvStart = EFILEIO
                 Exit Function
             End If
 
             subDspStatus()
 
             retval = RcvMain()
-            If retval <> 0 Then
+            If retval <> OK Then
                 RcvStart = retval
                 Exit Function
             End If
 
         Loop
 
-        RcvStart = 0
+        RcvStart = OK
 
     End Function
 
@@ -405,17 +405,17 @@ GetNext:
 
         retval = RcvStart()
 
-        If retval = 0 Then                      '正常終了
+        If retval = OK Then                      '正常終了
             gudtRcvInfo.dtmEnd = Now
             gudtRcvInfo.strStatus = "正常"
             frmH0601MT.ProgressBar1.Value = frmH0601MT.ProgressBar1.Maximum
 
         Else
             ' Canit is not called for 2, where the sender's CAN pair already ended the transfer.
-            If retval = 2 Then              '中断終了
+            If retval = EGOTCANCEL Then              '中断終了
                 gudtRcvInfo.strStatus = "中断"
             Else
-                If retval = 1 Then          'ETX(Ctrl-C)終了
+                If retval = EUSERABORT Then          'ETX(Ctrl-C)終了
                     gudtRcvInfo.strStatus = "中止"
                     Canit()
                 Else                        '異常終了
