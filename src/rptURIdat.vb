@@ -74,7 +74,7 @@ Public Class rptURIdat
         Using sr As New System.IO.StreamReader(strFile, System.Text.Encoding.Default)
             Do While sr.Peek() <> -1
                 strLine = sr.ReadLine
-                If System.Text.Encoding.GetEncoding("Shift_JIS").GetByteCount(strLine) <> 113 + intO Then Continue Do
+                If System.Text.Encoding.GetEncoding("Shift_JIS").GetByteCount(strLine) <> C_URI_KETA + intO Then Continue Do
 
                 objRow = dtbUri.NewRow
                 objRow("KUBN") = strLine.Substring(0, 2)
@@ -84,7 +84,7 @@ Public Class rptURIdat
                 objRow("GYO") = strLine.Substring(13, 4)
                 objRow("TANTO") = strLine.Substring(72, 5 + intO)
                 Select Case strLine.Substring(0, 2)
-                    Case "60"
+                    Case C_URIAGE_MEISAI
                         objRow("KUBN_NM") = "明細"
                         objRow("JAN") = strLine.Substring(17, 13)
                         objRow("BUMON") = strLine.Substring(46, 4)
@@ -93,7 +93,7 @@ Public Class rptURIdat
                         objRow("NEBIKI") = CDec(strLine.Substring(78 + intO, 9))
                         objRow("DDATE") = strLine.Substring(66, 6)
                         objRow("UTIME") = strLine.Substring(87 + intO, 6)
-                    Case "61"
+                    Case C_URIAGE_GOUKEI
                         If strLine.Substring(103 + intO, 1) = "1" Then
                             objRow("KUBN_NM") = "合計"
                         ElseIf CDec(strLine.Substring(78 + intO, 9)) <> 0 Then
