@@ -324,9 +324,9 @@ Module modH0601MT
         End If
         '2017/08/22 標準化対応↑
 
-        Dim strFolder2x As String = gstrAPL_PATH & C_DIR_HANDY
-        If My.Computer.FileSystem.DirectoryExists(strFolder2x) = False Then
-            My.Computer.FileSystem.CreateDirectory(strFolder2x)
+        Dim strFolderHandy As String = gstrAPL_PATH & C_DIR_HANDY
+        If My.Computer.FileSystem.DirectoryExists(strFolderHandy) = False Then
+            My.Computer.FileSystem.CreateDirectory(strFolderHandy)
         End If
 
         ' The backup folder is created inside the Handy folder, so its path follows whatever
@@ -876,7 +876,7 @@ Module modH0601MT
         Dim strFnameNEW As String = System.Windows.Forms.Application.StartupPath & C_DIR_HANDY & "\" & _
                                  C_FILE_履歴
 
-        Dim strFS2x As String = ","
+        Dim strDelimiter As String = ","
         Dim strFields() As String
         Dim intFpos As Integer
         Dim strWk As String = ""
@@ -911,7 +911,7 @@ Module modH0601MT
         Using objHist As New Microsoft.VisualBasic.FileIO.TextFieldParser _
               (strFnameNEW, System.Text.Encoding.Default)
 
-            objHist.SetDelimiters(strFS2x)
+            objHist.SetDelimiters(strDelimiter)
 
             While Not objHist.EndOfData
                 strFields = objHist.ReadFields()
@@ -1014,7 +1014,7 @@ Module modH0601MT
     '　年末年始の旧年日付や受信ミスの旧年日付を防ぐ
     Private Function fncCheckOldData(ByVal strRecvDate As String) As Boolean
         Dim inti As Integer
-        Dim str2年前 As String
+        Dim str受信日付 As String
 
         Try
             ' The date is expected to be 8 characters followed by a space, for example "15/08/12
@@ -1022,10 +1022,10 @@ Module modH0601MT
             ' keeps the row. A parse failure is logged first.
             inti = strRecvDate.IndexOf(" "c)
             If inti = 8 Then
-                str2年前 = "20" & strRecvDate.Substring(0, 8)
+                str受信日付 = "20" & strRecvDate.Substring(0, 8)
                 ' Rows are dropped when they are more than two months older than today, not two
                 ' years.
-                If CDate(str2年前) < Today.AddMonths(-2) Then
+                If CDate(str受信日付) < Today.AddMonths(-2) Then
                     Return False
                 End If
             End If
