@@ -454,7 +454,7 @@ Module modSerial
         ' gives table(0)=0 Xor 0x4100 Xor 0x42 = 0x4142.
         chrCp = (ushCrc >> 8) And 255
         ushCrcHi = gushCrcTab16(chrCp)
-        UpdCRC16 = CUShort(ushCrcHi Xor (ushCrc << 8) Xor ushCp)
+        UpdCRC16 = ushCrcHi Xor (ushCrc << 8) Xor ushCp
 
     End Function
 
