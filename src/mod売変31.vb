@@ -24,8 +24,8 @@ Module mod売変31
         Dim udtNewSyohn As clsSYOHN.mclsSYOHN.Data = udtSyohn
         Dim decKOSU As Decimal = 0
 
-        If IsNumeric(strRowData(5)) Then
-            decKOSU = CDec(strRowData(5))
+        If IsNumeric(strRowData(HtFldNum.数量)) Then
+            decKOSU = CDec(strRowData(HtFldNum.数量))
         End If
         ' A non-numeric quantity counts as zero, so the row is skipped.
         If decKOSU = 0 Then
@@ -34,8 +34,8 @@ Module mod売変31
 
 
         ' A non-numeric price leaves the new price at 0.
-        If IsNumeric(strRowData(3)) Then
-            decNewTanka = CDec(strRowData(3))
+        If IsNumeric(strRowData(HtFldNum.汎用)) Then
+            decNewTanka = CDec(strRowData(HtFldNum.汎用))
         End If
 
         '売上消費税区分
@@ -533,7 +533,7 @@ Module mod売変31
                         Return -2
                     End If
                 End If
-                gobj共通JAN.mlngInJAN = CLng(gintJan1Hedda.ToString("00") & intMaker.ToString("000").ToString & gobjCommDB.mintLabelSEQ_999.ToString("0000000"))
+                gobj共通JAN.mlngInJAN = CLng(gintJan1Hedda.ToString("00") & intMaker.ToString("000") & gobjCommDB.mintLabelSEQ_999.ToString("0000000"))
             End If
 
             ' A code that fails fncＪＡＮ_Chk_Add is skipped and the next sequence value is
