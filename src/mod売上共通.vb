@@ -12,7 +12,7 @@ Module mod売上共通
 
         ' The JAN and the other fields are converted from text implicitly, so a non-numeric value
         ' throws here.
-        lngJAN = strFields(12)
+        lngJAN = strFields(Field_M.JAN)
         intSOUSA = 0
         strErrMsg = ""
 
@@ -26,7 +26,7 @@ Module mod売上共通
         ' master. Cost is then estimated from the department's cost rate.
         If lngJAN = 0 Then
             gobjBUMON.mudtBUMON(0).mintKAISYA = gintIni会社
-            gobjBUMON.mudtBUMON(0).mintCD = CInt(strFields(10))
+            gobjBUMON.mudtBUMON(0).mintCD = CInt(strFields(Field_M.BUMON))
             blnRet = gobjBUMON.fnc部門_get()
             If Not blnRet Then
                 strErrMsg = strErrMsg & "　／部門未登録"
@@ -35,7 +35,7 @@ Module mod売上共通
             ' The sales-based rate is only used when the department was found and holds no rate of
             ' its own.
             If decKaRate = 0 And blnRet Then
-                decKaRate = Get原価率(gobjBUMON.mudtBUMON(0).mintCD, strFields(2))
+                decKaRate = Get原価率(gobjBUMON.mudtBUMON(0).mintCD, strFields(Field_M.TENPO))
             End If
             gobjSYOHN.sub商品_Clear_All()
             With gobjSYOHN.mudtSYOHN(0)
@@ -43,7 +43,7 @@ Module mod売上共通
                 .mintBUMON = gobjBUMON.mudtBUMON(0).mintCD
                 .mintITAK = gobjBUMON.mudtBUMON(0).mintIKUBN
                 '2016/02/15 消費税増税対応　ここから
-                .mdecSDKIN = CDec(strFields(19)) * decKaRate / 100
+                .mdecSDKIN = CDec(strFields(Field_M.UKIN)) * decKaRate / 100
                 ' Cost is the amount in field 19 times the rate / 100, rounded to a whole number.
                 ' For example, 1,000 at 65 gives 650.
                 .mdecSDKIN = fncRound(.mdecSDKIN, 0, gintRound歩積_原価)
@@ -57,14 +57,14 @@ Module mod売上共通
                 ' With a fixed burden of 5, the example above gives 650 + 13.00 + 5 = 668.00.
                 .mdecDKIN = .mdecSDKIN + .mdecBUDUMI_PKIN + .mdecBUDUMI_KIN
                 .mdecDKINS = fncGet税込額(.mdecDKIN, gintRound歩積_原価, .mintBUMON, gintPC処理日)
-                .mdecUKIN = strFields(19)
-                .mdecUKINS = strFields(20)
+                .mdecUKIN = strFields(Field_M.UKIN)
+                .mdecUKINS = strFields(Field_M.UKINS)
             End With
         Else
             gobjSYOHN.sub商品_Clear_All()
             With gobjSYOHN.mudtSYOHN(0)
                 .mintKAISYA = gintIni会社
-                .mintTENPO = strFields(2)
+                .mintTENPO = strFields(Field_M.TENPO)
                 .mlngCD = lngJAN
                 blnRet = gobjSYOHN.fnc商品_get()
                 If Not blnRet Then
@@ -89,23 +89,23 @@ Module mod売上共通
             ' write.
             .intLine = lstM.Count + 1
             .intMKUBN = gobjSYOHN.mudtSYOHN(0).mintSETKUB
-            .intGYO = strFields(8)
+            .intGYO = strFields(Field_M.GYO)
             .intBGYO = 0
-            .lngTANTO = strFields(9)
+            .lngTANTO = strFields(Field_M.TANTO)
             .intSIIRE = gobjSYOHN.mudtSYOHN(0).mintSIIRE
             .intMAKER = gobjSYOHN.mudtSYOHN(0).mintMAKER
-            .intBUMON = strFields(10)
-            .intKYKSU = strFields(11)
+            .intBUMON = strFields(Field_M.BUMON)
+            .intKYKSU = strFields(Field_M.KYKSU)
             .lngJan_Old = 0
             .decZKOSU_Old = 0
             .decZDKEI_Old = 0
             .decZUKEI_Old = 0
-            .lngJAN = strFields(12)
-            .intMIX = strFields(13)
+            .lngJAN = strFields(Field_M.JAN)
+            .intMIX = strFields(Field_M.MIX)
             .intITAK = gobjSYOHN.mudtSYOHN(0).mintITAK
-            .intTOKUBAI = strFields(14)
-            .intTAXKUBN = strFields(15)
-            .decKOSU = strFields(16)
+            .intTOKUBAI = strFields(Field_M.TOKUBAI)
+            .intTAXKUBN = strFields(Field_M.TAXKUBN)
+            .decKOSU = strFields(Field_M.KOSU)
             .decBUDUMI_P = gobjSYOHN.mudtSYOHN(0).mdecBUDUMI_P
             .decBUDUMI_PKIN = gobjSYOHN.mudtSYOHN(0).mdecBUDUMI_PKIN
             .decBUDUMI_KIN = gobjSYOHN.mudtSYOHN(0).mdecBUDUMI_KIN
@@ -128,29 +128,29 @@ Module mod売上共通
             .decSDKEIS = fncGet税込額(.decSDKEI, gintRound歩積_原価, gobjSYOHN.mudtSYOHN(0).mintBUMON, gintPC処理日)
             .decUKIN = gobjSYOHN.mudtSYOHN(0).mdecUKIN
             .decUKINS = gobjSYOHN.mudtSYOHN(0).mdecUKINS
-            .decURKIN = strFields(21)
-            .decURKINS = strFields(22)
+            .decURKIN = strFields(Field_M.URKIN)
+            .decURKINS = strFields(Field_M.URKINS)
             .decDKEI = fncRound((.decDKIN * .decKOSU), 0, gintRound売上_原価)
             .decDKEIS = fncRound((.decDKINS * .decKOSU), 0, gintRound売上_原価)
             .decUKEI = fncRound((.decUKIN * .decKOSU), 0, gintRound売上_売価)
             .decUKEIS = fncRound((.decUKINS * .decKOSU), 0, gintRound売上_売価)
-            .decURKEN = strFields(23)
-            .decURKES = strFields(24)
-            .intNKUBN = strFields(25)
+            .decURKEN = strFields(Field_M.URKEI)
+            .decURKES = strFields(Field_M.URKEIS)
+            .intNKUBN = strFields(Field_M.NKUBN)
             ' The discount is the list total minus the actual sales total. For example, 1,200 −
             ' 1,000 gives 200. It is forced to 0 when field 27 is 0.
             .decNEBK = .decUKEI - .decURKEN
-            .decNEBKS = strFields(27)
+            .decNEBKS = strFields(Field_M.NEBKS)
             If .decNEBKS = 0 Then
                 .decNEBK = 0
             End If
-            .decSKEIANBN = strFields(28)
-            .decMIXANBN = strFields(29)
-            .decTAXANBN = strFields(30)
-            .intKYKSO = strFields(31)
+            .decSKEIANBN = strFields(Field_M.SKEIANBN)
+            .decMIXANBN = strFields(Field_M.MIXANBN)
+            .decTAXANBN = strFields(Field_M.TAXANBN)
+            .intKYKSO = strFields(Field_M.KYKSO)
             ' Both customer-count fields take field 31.
-            .intKYKSO1 = CInt(strFields(31))
-            .intUTIME = CInt(strFields(32))
+            .intKYKSO1 = CInt(strFields(Field_M.KYKSO))
+            .intUTIME = CInt(strFields(Field_M.UTIME))
             .intZKOSIN = 0
             .strHINBAN = gobjSYOHN.mudtSYOHN(0).mstrHINBAN
             .intCOLONO = gobjSYOHN.mudtSYOHN(0).mintCOLONO
@@ -345,10 +345,10 @@ Module mod売上共通
         With udtT
             ' The row number is the count before adding, so the first total row gets 0.
             .intGYO = lstT.Count
-            .lngTANTO = strFields(10)
-            .intKYKSO = strFields(11)
-            .intUTIME = strFields(12)
-            .intDKUBN = strFields(13)
+            .lngTANTO = strFields(Field_G.TANTO)
+            .intKYKSO = strFields(Field_G.KYKSO)
+            .intUTIME = strFields(Field_G.UTIME)
+            .intDKUBN = strFields(Field_G.DKUBN)
             .DecDATA1 = strFields(14)
             .DecDATA2 = strFields(15)
             .DecDATA3 = strFields(16)
@@ -371,11 +371,11 @@ Module mod売上共通
         ' Only the first total row of a slip sets the slip key that the check, insert and log use.
         If lstT.Count = 1 Then
             With gobjURTZ
-                .mudtKey.intS_DATE = strFields(1)
-                .mudtKey.intTENPO = strFields(2)
-                .mudtKey.intREGNO = strFields(3)
-                .mudtKey.intKUBN = strFields(4)
-                .mudtKey.lngCCD = strFields(6)
+                .mudtKey.intS_DATE = strFields(Field_G.S_DATE)
+                .mudtKey.intTENPO = strFields(Field_G.TENPO)
+                .mudtKey.intREGNO = strFields(Field_G.REGNO)
+                .mudtKey.intKUBN = strFields(Field_G.KUBN)
+                .mudtKey.lngCCD = strFields(Field_G.CCD)
                 gobjKmf.mintKaisya = gintIni会社
                 ' A positive ordering-customer code is mapped to the customer master code.
                 ' Otherwise, or when no match is found, the code is used as it stands.
@@ -388,8 +388,8 @@ Module mod売上共通
                 Else
                     .mudtKey.lngKYAKU = .mudtKey.lngCCD
                 End If
-                .mudtKey.intDDATE = strFields(7)
-                .mudtKey.intDENP = strFields(8)
+                .mudtKey.intDDATE = strFields(Field_G.DDATE)
+                .mudtKey.intDENP = strFields(Field_G.DENP)
                 ' With this setting both the sales date and the slip date are replaced by the PC
                 ' processing date.
                 If gblnUse売上PC処理日 Then
