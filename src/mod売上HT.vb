@@ -26,7 +26,6 @@ Module mod売上HT
         Dim intCols As Integer  '行の桁数
         Dim strChk1 As String   '行の区分判別用
         Dim strY As String      '異常売上ﾃﾞｰﾀ通知用の伝票番号退避
-        Dim strTanto As String
         Dim decT_MK As Decimal = 0
         Dim strErrMsg As String
         '
@@ -45,7 +44,6 @@ Module mod売上HT
         strFileInfo = fi.Directory.Name & "\" & fi.Name '処理対象ファイル名セット
         strErrMsg = ""
         strChk1 = ""
-        strTanto = ""
 
         'エラーファイルが存在する場合はその前に全て消しておく。
         strERR_DATA = Application.StartupPath & C_DIR_HANDY & "\HtErr.dat"
@@ -95,7 +93,7 @@ Module mod売上HT
                             fncSetFieldMeisai(strLine, strRowData)
                             ' A new slip number without a closing total line writes out the
                             ' previous slip first, so its items are not mixed with this line's.
-                            If blnE_YN = True AndAlso strY <> strRowData(7) Then        '前回の明細行より伝票番号が異なる
+                            If blnE_YN = True AndAlso strY <> strRowData(Field_M.DENP) Then        '前回の明細行より伝票番号が異なる
                                 strID = "●異常売上ﾃﾞｰﾀ。合計行なしで異なる伝票番号の明細行となる、  伝票番号=" & strY & "  ﾌｧｲﾙ名=" & strFileInfo
                                 Call subPutLog(strID)                                           '異常ログ作成
                                 frmToDB.lblResultMsg.Text = strID
@@ -104,12 +102,12 @@ Module mod売上HT
                             End If
 
 
-                            strY = strRowData(7)        '伝票番号退避
+                            strY = strRowData(Field_M.DENP)        '伝票番号退避
                             blnE_YN = True
 
-                            strTanto = fncSetMeisaiData(strRowData, mlstM)
+                            strErrMsg = fncSetMeisaiData(strRowData, mlstM)
 
-                            If strTanto = "" Then
+                            If strErrMsg = "" Then
                                 ' An empty return from fncSetMeisaiData is taken to mean this
                                 ' line's item was just added as the last element of mlstM.
                                 If mlstM(mlstM.Count - 1).intMKUBN = 1 And mlstM(mlstM.Count - 1).decKOSU <> 0 Then
@@ -117,10 +115,10 @@ Module mod売上HT
 
                                     'バラ商品情報をMasterを検索し書き込む
                                     '個数0の場合はJANは書き込まれないので不要
-                                    Dim iBara As Integer = fncAdd売上バラ(mlstM(mlstM.Count - 1), mlstBara, CInt(strRowData(2)))
+                                    Dim iBara As Integer = fncAdd売上バラ(mlstM(mlstM.Count - 1), mlstBara, CInt(strRowData(Field_M.TENPO)))
                                     'バラ商品マスタが存在しない場合はエラー
                                     If iBara < 0 Then
-                                        strID = "●異常売上ﾃﾞｰﾀ。バラ商品情報 無し。  JAN=" & strRowData(12) & "  部門番号=" & strRowData(10) & "  伝票番号=" & strY & "  ﾌｧｲﾙ名=" & strFileInfo
+                                        strID = "●異常売上ﾃﾞｰﾀ。バラ商品情報 無し。  JAN=" & strRowData(Field_M.JAN) & "  部門番号=" & strRowData(Field_M.BUMON) & "  伝票番号=" & strY & "  ﾌｧｲﾙ名=" & strFileInfo
                                         subPutLog(strID)                '異常ログ作成
                                         frmToDB.lblResultMsg.Text = strID
                                         Call subAppendErrFile_売上(strRowData, "バラ商品無し", " ", " ")
@@ -128,10 +126,10 @@ Module mod売上HT
                                     End If
                                 End If
                             Else
-                                strID = "●異常売上ﾃﾞｰﾀ。商品ｺｰﾄﾞ 又は 部門ｺｰﾄﾞ 無し。  JAN=" & strRowData(12) & "  部門番号=" & strRowData(10) & "  伝票番号=" & strY & "  ﾌｧｲﾙ名=" & strFileInfo
+                                strID = "●異常売上ﾃﾞｰﾀ。商品ｺｰﾄﾞ 又は 部門ｺｰﾄﾞ 無し。  JAN=" & strRowData(Field_M.JAN) & "  部門番号=" & strRowData(Field_M.BUMON) & "  伝票番号=" & strY & "  ﾌｧｲﾙ名=" & strFileInfo
                                 subPutLog(strID)                '異常ログ作成
                                 frmToDB.lblResultMsg.Text = strID
-                                Call subAppendErrFile_売上(strRowData, strTanto, " ", " ")
+                                Call subAppendErrFile_売上(strRowData, strErrMsg, " ", " ")
                                 gint内容不正件数_売上 += 1
                             End If
 
@@ -268,8 +266,8 @@ Module mod売上HT
         If decG <> 0 Then
             ' With zero quantity both unit prices stay 0. Example: 1000 at 78 = 100 with quantity
             ' 3 gives decT 300 and decURKENS 333.33, and Int floors it to 333.
-            decT = CDec(decU - decM) / decG
-            decURKENS = CDec(decU) / decG
+            decT = (decU - decM) / decG
+            decURKENS = decU / decG
         End If
 
         strFields(0) = str1Line.Substring(0, 2)
@@ -322,7 +320,7 @@ Module mod売上HT
         Dim iDate As Integer = CInt(strFields(1))
         If strFields(15) = "1" Then
             Dim decU1 As Decimal
-            decU1 = fncGet税抜額(CDec(decU - decM), gint端数処理, intBUMON, iDate) '該当レコードの金額算出
+            decU1 = fncGet税抜額(decU - decM, gint端数処理, intBUMON, iDate) '該当レコードの金額算出
             strFields(23) = decU1.ToString
 
             strFields(21) = fncGet税抜額(decT, gint端数処理, intBUMON, iDate).ToString                 '単価税抜額
