@@ -31,16 +31,16 @@ Module mod仕入
 
         Dim blnHit As Boolean = False
 
-        If IsNumeric(strRowData(11)) Then decMEISAI_DKIN = CDec(strRowData(11))
-        If IsNumeric(strRowData(12)) Then decMEISAI_UKIN = CDec(strRowData(12))
+        If IsNumeric(strRowData(HtFldNum.原価)) Then decMEISAI_DKIN = CDec(strRowData(HtFldNum.原価))
+        If IsNumeric(strRowData(HtFldNum.売価)) Then decMEISAI_UKIN = CDec(strRowData(HtFldNum.売価))
 
         '区分を数値に変換(code)
-        If strRowData(0) = "23" Then
+        If strRowData(HtFldNum.区分) = "23" Then
             intKUBN = 11
         End If
 
-        If String.IsNullOrWhiteSpace(strRowData(10)) = False Then intHinbanSiire = CInt(strRowData(10)) '品番コードは"空"の場合あり。
-        If String.IsNullOrWhiteSpace(strRowData(9)) = False Then intSIIRE_Def = CInt(strRowData(9)) '仕入先のコードは必須
+        If String.IsNullOrWhiteSpace(strRowData(HtFldNum.帳合)) = False Then intHinbanSiire = CInt(strRowData(HtFldNum.帳合)) '品番コードは"空"の場合あり。
+        If String.IsNullOrWhiteSpace(strRowData(HtFldNum.仕入)) = False Then intSIIRE_Def = CInt(strRowData(HtFldNum.仕入)) '仕入先のコードは必須
 
         ' The row's supplier and the item-number supplier must agree. With gblnErrOK the row
         ' continues flagged with -14; otherwise it is rejected with -4. An empty item-number
@@ -125,18 +125,18 @@ Module mod仕入
 
         With mudtKey
             .intS_DATE = gintPC処理日
-            .intTENPO = CInt(strRowData(1))
+            .intTENPO = CInt(strRowData(HtFldNum.店番))
             .intKUBN = intKUBN
             .intSIIRE = intSIIRE_Def
             ' A six-character row value becomes an eight-digit integer with 20 in front.
-            .intDDATE = CInt("20" & strRowData(6))
-            .intDENP = CInt(strRowData(3))
+            .intDDATE = CInt("20" & strRowData(HtFldNum.日付))
+            .intDENP = CInt(strRowData(HtFldNum.汎用))
             .intCYOUAI = intHinbanSiire
         End With
 
         ' The person in charge is held on the shared object, so the last row processed sets it for
         ' the slip.
-        gobjSITZ.mlngTANTO = CLng(strRowData(8))
+        gobjSITZ.mlngTANTO = CLng(strRowData(HtFldNum.担当))
 
         With udtM
             ' A zero-quantity row is not added, so the next row reuses its line number.
@@ -151,7 +151,7 @@ Module mod仕入
             .intHAHOU = gobjSIIRE.mudtSIIRE(0).mintHAHOU
             .intITAK = udtSYOHN.mintITAK
             .intTAXKUBN = udtSYOHN.mintSIRTAX
-            .decKOSU = CDec(strRowData(5))
+            .decKOSU = CDec(strRowData(HtFldNum.数量))
             .decBUDUMI_P = udtSYOHN.mdecBUDUMI_P
             .decBUDUMI_PKIN = udtSYOHN.mdecBUDUMI_PKIN
             .decBUDUMI_KIN = udtSYOHN.mdecBUDUMI_KIN

@@ -79,30 +79,30 @@ Module mod仕入Mate2
 
         ' A blank or non-numeric price column leaves 0. Only values above 0 replace master prices,
         ' so 0 or a negative value in the handheld keeps the master price.
-        If IsNumeric(strRowData(11)) = True Then
-            decHPRICE = CDec(strRowData(11))
+        If IsNumeric(strRowData(HtFldNum.原価)) = True Then
+            decHPRICE = CDec(strRowData(HtFldNum.原価))
         End If
-        If IsNumeric(strRowData(12)) = True Then
-            decBDRITU = CDec(strRowData(12))
+        If IsNumeric(strRowData(HtFldNum.売価)) = True Then
+            decBDRITU = CDec(strRowData(HtFldNum.売価))
         End If
 
         '-----------------
         '取引区分
         '-----------------
-        If strRowData(0) = "23" Then
+        If strRowData(HtFldNum.区分) = "23" Then
             ' Transaction code "23" gives slip class 11; every other code gives 1.
             intKUBN = 11
         End If
 
         '-----------
 
-        If Not String.IsNullOrWhiteSpace(strRowData(10)) Then
+        If Not String.IsNullOrWhiteSpace(strRowData(HtFldNum.帳合)) Then
             ' CInt throws on a nonblank non-numeric value. A blank column leaves 0.
-            intSIIRE_OLD = CInt(strRowData(10))
+            intSIIRE_OLD = CInt(strRowData(HtFldNum.帳合))
         End If
 
-        If Not String.IsNullOrWhiteSpace(strRowData(9)) Then
-            intSIIRE = CInt(strRowData(9))
+        If Not String.IsNullOrWhiteSpace(strRowData(HtFldNum.仕入)) Then
+            intSIIRE = CInt(strRowData(HtFldNum.仕入))
         End If
 
         ' When column 9 and column 10 differ, column 10 (帳合先) must be nonblank and found in the
@@ -203,16 +203,16 @@ Module mod仕入Mate2
             .intS_DATE = gintPC処理日
             ' Columns 1, 3, 5, 6 and 8 are converted without checks, so a blank or non-numeric
             ' value throws instead of returning an error code.
-            .intTENPO = CInt(strRowData(1))
+            .intTENPO = CInt(strRowData(HtFldNum.店番))
             .intKUBN = intKUBN
             .intSIIRE = intSIIRE
             ' "20" is prepended to column 6, so that column carries a date without its century.
-            .intDDATE = CInt("20" & strRowData(6))
-            .intDENP = CInt(strRowData(3))
+            .intDDATE = CInt("20" & strRowData(HtFldNum.日付))
+            .intDENP = CInt(strRowData(HtFldNum.汎用))
             .intCYOUAI = intSIIRE_OLD
 
         End With
-        gobjSITZ.mlngTANTO = CLng(strRowData(8))
+        gobjSITZ.mlngTANTO = CLng(strRowData(HtFldNum.担当))
 
         '---------
         '仕入明細
@@ -235,7 +235,7 @@ Module mod仕入Mate2
         '2:非課税
 
 
-        udtM.decKOSU = CDec(strRowData(5))
+        udtM.decKOSU = CDec(strRowData(HtFldNum.数量))
         '歩積(円/ｹｰｽ)
         udtM.decBUDUMI_P = udtSYOHN.mdecBUDUMI_P
         '売歩積(%)
@@ -583,28 +583,28 @@ Module mod仕入Mate2
         Dim decHPRICE As Decimal = 0                         ''2.1.3
         Dim decBDRITU As Decimal = 0                         ''2.1.3
 
-        If IsNumeric(strRowData(11)) = True Then
-            decHPRICE = CDec(strRowData(11))
+        If IsNumeric(strRowData(HtFldNum.原価)) = True Then
+            decHPRICE = CDec(strRowData(HtFldNum.原価))
         End If
-        If IsNumeric(strRowData(12)) = True Then
-            decBDRITU = CDec(strRowData(12))
+        If IsNumeric(strRowData(HtFldNum.売価)) = True Then
+            decBDRITU = CDec(strRowData(HtFldNum.売価))
         End If
 
         '-----------------
         '取引区分
         '-----------------
-        If strRowData(0) = "23" Then
+        If strRowData(HtFldNum.区分) = "23" Then
             intKUBN = 11
         End If
 
         '-----------
 
-        If Not String.IsNullOrWhiteSpace(strRowData(10)) Then
-            intSIIRE_OLD = CInt(strRowData(10))
+        If Not String.IsNullOrWhiteSpace(strRowData(HtFldNum.帳合)) Then
+            intSIIRE_OLD = CInt(strRowData(HtFldNum.帳合))
         End If
 
-        If Not String.IsNullOrWhiteSpace(strRowData(9)) Then
-            intSIIRE = CInt(strRowData(9))
+        If Not String.IsNullOrWhiteSpace(strRowData(HtFldNum.仕入)) Then
+            intSIIRE = CInt(strRowData(HtFldNum.仕入))
         End If
 
         If intSIIRE <> intSIIRE_OLD Then
@@ -667,15 +667,15 @@ Module mod仕入Mate2
         With mudtKey
 
             .intS_DATE = gintPC処理日
-            .intTENPO = CInt(strRowData(1))
+            .intTENPO = CInt(strRowData(HtFldNum.店番))
             .intKUBN = intKUBN
             .intSIIRE = intSIIRE
-            .intDDATE = CInt("20" & strRowData(6))
-            .intDENP = CInt(strRowData(3))
+            .intDDATE = CInt("20" & strRowData(HtFldNum.日付))
+            .intDENP = CInt(strRowData(HtFldNum.汎用))
             .intCYOUAI = intSIIRE_OLD
 
         End With
-        gobjSITZ.mlngTANTO = CLng(strRowData(8))
+        gobjSITZ.mlngTANTO = CLng(strRowData(HtFldNum.担当))
 
         '---------
         '仕入明細
@@ -687,14 +687,14 @@ Module mod仕入Mate2
         udtM.lngTANTO = gobjSITZ.mlngTANTO
         udtM.intMAKER = udtM_HACY.intMAKER
         udtM.intBUMON = udtM_HACY.intBUMON                    '1.0.7
-        udtM.lngJAN = CLng(strRowData(4))
+        udtM.lngJAN = CLng(strRowData(HtFldNum.商品))
 
         udtM.intTOKUBAI = udtM_HACY.intTOKUBAI
         udtM.intHAHOU = udtM_HACY.intHAHOU
         udtM.intITAK = udtM_HACY.intITAK
         udtM.intTAXKUBN = udtM_HACY.intTAXKUBN
 
-        udtM.decKOSU = CDec(strRowData(5))
+        udtM.decKOSU = CDec(strRowData(HtFldNum.数量))
         udtM.decDKIN = udtM_HACY.decDKIN
         udtM.decDKINS = udtM_HACY.decDKINS
         udtM.decUKIN = udtM_HACY.decUKIN

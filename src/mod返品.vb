@@ -53,12 +53,12 @@ Module mod返品
         decUKIN = 0
         ' A blank or non-numeric cost or price becomes 0, and only values above 0 replace the
         ' product master prices below.
-        If IsNumeric(strRowData(11)) = True Then decDKIN = CDec(strRowData(11))
-        If IsNumeric(strRowData(12)) = True Then decUKIN = CDec(strRowData(12))
+        If IsNumeric(strRowData(HtFldNum.原価)) = True Then decDKIN = CDec(strRowData(HtFldNum.原価))
+        If IsNumeric(strRowData(HtFldNum.売価)) = True Then decUKIN = CDec(strRowData(HtFldNum.売価))
 
         intKUBN = 2
 
-        If strRowData(0) = "53" Then
+        If strRowData(HtFldNum.区分) = "53" Then
             ' 返品(処分)は、仕入区分「12」で作成する
             intKUBN = 12
         End If
@@ -75,11 +75,11 @@ Module mod返品
         End If
 
         '帳合先処理(仕入先・問屋)(2007.01.24)
-        If String.IsNullOrWhiteSpace(strRowData(10)) = False Then
-            intCYOUAI = CInt(strRowData(10))
+        If String.IsNullOrWhiteSpace(strRowData(HtFldNum.帳合)) = False Then
+            intCYOUAI = CInt(strRowData(HtFldNum.帳合))
         End If
-        If String.IsNullOrWhiteSpace(strRowData(9)) = False Then
-            intSIIRE = CInt(strRowData(9))
+        If String.IsNullOrWhiteSpace(strRowData(HtFldNum.仕入)) = False Then
+            intSIIRE = CInt(strRowData(HtFldNum.仕入))
         End If
 
 
@@ -196,16 +196,16 @@ Module mod返品
         ' 共通部分 格納
         '条件キー
         mudtKey.intS_DATE = gintPC処理日                   ' 処理日
-        mudtKey.intTENPO = CInt(strRowData(1))             ' 店舗
+        mudtKey.intTENPO = CInt(strRowData(HtFldNum.店番))   ' 店舗
         mudtKey.intKUBN = intKUBN                          ' 区分
         mudtKey.intSIIRE = intSIIRE                        ' 仕入先
         ' The six-digit date field is prefixed with "20" to give an eight-digit key date.
-        mudtKey.intDDATE = CInt("20" & strRowData(6))      ' DデータのKEY化する日付
+        mudtKey.intDDATE = CInt("20" & strRowData(HtFldNum.日付)) ' DデータのKEY化する日付
         If gint返品DDATE = 1 Then
             ' With gint返品DDATE set to 1, all returns fall under one fixed key date.
             mudtKey.intDDATE = 20991231
         End If
-        mudtKey.intDENP = CInt(strRowData(3))              ' 伝票
+        mudtKey.intDENP = CInt(strRowData(HtFldNum.汎用))    ' 伝票
         mudtKey.intCYOUAI = intCYOUAI                      ' 帳合先
 
         ' A slip number of 0 or 1 is replaced with the next sequence number.
@@ -215,7 +215,7 @@ Module mod返品
         End If
 
 
-        gobjSITZ.mlngTANTO = CLng(strRowData(8))
+        gobjSITZ.mlngTANTO = CLng(strRowData(HtFldNum.担当))
         ' Line numbers start at 1; zero-quantity rows are not added, so they take no line number.
         udtSITZ.intLine = mlstM.Count + 1                  ' 行
         udtSITZ.intMKUBN = udtSYOHN.mintSETKUB             ' 伝票区分
@@ -228,7 +228,7 @@ Module mod返品
         udtSITZ.intHAHOU = gobjSIIRE.mudtSIIRE(0).mintHAHOU ' 配賦区分
         udtSITZ.intITAK = udtSYOHN.mintITAK                ' 委託区分
         udtSITZ.intTAXKUBN = udtSYOHN.mintSIRTAX           ' 課税区分
-        udtSITZ.decKOSU = CDec(strRowData(5)) ' 個数(マイナスセットにて返品を表している)
+        udtSITZ.decKOSU = CDec(strRowData(HtFldNum.数量)) ' 個数(マイナスセットにて返品を表している)
 
         '原単価外税・売上
         udtSITZ.decDKIN = udtSYOHN.mdecDKIN                ' 原単価外税
