@@ -57,7 +57,7 @@ Module mod仕入Mate2
         Dim intRet As Integer
         Dim intSIIRE As Integer
         Dim intKUBN As Integer
-        Dim intRowNum As Integer
+        Dim int名称文字数 As Integer
         Dim blnRet As Boolean
 
         '初期化
@@ -70,12 +70,12 @@ Module mod仕入Mate2
         intTAXKUBN = 0
         ' Color and size names are cut to this length by fncTrimByteSize; product names are cut to
         ' 30.
-        intRowNum = 10                 '名称取得文字数
-        Dim intSIIRE_OLD As Integer = 0
+        int名称文字数 = 10                 '名称取得文字数
+        Dim intCYOUAI As Integer = 0
         intRet = 0
 
         Dim decHPRICE As Decimal = 0
-        Dim decBDRITU As Decimal = 0
+        Dim decMEISAI_UKIN As Decimal = 0
 
         ' A blank or non-numeric price column leaves 0. Only values above 0 replace master prices,
         ' so 0 or a negative value in the handheld keeps the master price.
@@ -83,7 +83,7 @@ Module mod仕入Mate2
             decHPRICE = CDec(strRowData(HtFldNum.原価))
         End If
         If IsNumeric(strRowData(HtFldNum.売価)) = True Then
-            decBDRITU = CDec(strRowData(HtFldNum.売価))
+            decMEISAI_UKIN = CDec(strRowData(HtFldNum.売価))
         End If
 
         '-----------------
@@ -98,7 +98,7 @@ Module mod仕入Mate2
 
         If Not String.IsNullOrWhiteSpace(strRowData(HtFldNum.帳合)) Then
             ' CInt throws on a nonblank non-numeric value. A blank column leaves 0.
-            intSIIRE_OLD = CInt(strRowData(HtFldNum.帳合))
+            intCYOUAI = CInt(strRowData(HtFldNum.帳合))
         End If
 
         If Not String.IsNullOrWhiteSpace(strRowData(HtFldNum.仕入)) Then
@@ -107,8 +107,8 @@ Module mod仕入Mate2
 
         ' When column 9 and column 10 differ, column 10 (帳合先) must be nonblank and found in the
         ' supplier master. Otherwise the result is -14 with gblnErrOK, or -4 without it.
-        If intSIIRE <> intSIIRE_OLD Then
-            If intSIIRE_OLD = 0 Then
+        If intSIIRE <> intCYOUAI Then
+            If intCYOUAI = 0 Then
                 If gblnErrOK Then
                     '読み飛ばさない。
                     intRet = -14
@@ -120,7 +120,7 @@ Module mod仕入Mate2
             Else
                 gobjSIIRE.mudtSIIRE = New clsSIIRE.mclsSIIRE.Data() {New clsSIIRE.mclsSIIRE.Data}      '20130310
                 gobjSIIRE.mudtSIIRE(0).mintKAISYA = gintIni会社
-                gobjSIIRE.mudtSIIRE(0).mintCD = intSIIRE_OLD
+                gobjSIIRE.mudtSIIRE(0).mintCD = intCYOUAI
                 blnRet = gobjSIIRE.fnc仕入先_get()
                 If blnRet = False Then
                     If gblnErrOK Then
@@ -165,7 +165,7 @@ Module mod仕入Mate2
             ' With gint帳合先Type = 1, the 帳合先 written to the key comes from the supplier master and
             ' replaces column 10.
             If gint帳合先Type = 1 Then
-                intSIIRE_OLD = gobjSIIRE.mudtSIIRE(0).mintCYOUAI
+                intCYOUAI = gobjSIIRE.mudtSIIRE(0).mintCYOUAI
             End If
         End If
 
@@ -209,7 +209,7 @@ Module mod仕入Mate2
             ' "20" is prepended to column 6, so that column carries a date without its century.
             .intDDATE = CInt("20" & strRowData(HtFldNum.日付))
             .intDENP = CInt(strRowData(HtFldNum.汎用))
-            .intCYOUAI = intSIIRE_OLD
+            .intCYOUAI = intCYOUAI
 
         End With
         gobjSITZ.mlngTANTO = CLng(strRowData(HtFldNum.担当))
@@ -293,11 +293,11 @@ Module mod仕入Mate2
             ' The handheld selling price is taken as tax-included. With gintHT売価税種別 = 1 it is
             ' taken as tax-excluded instead, and the second pair of assignments overrides the
             ' first.
-            If decBDRITU > 0 Then
-                udtM.decUKINS = decBDRITU
+            If decMEISAI_UKIN > 0 Then
+                udtM.decUKINS = decMEISAI_UKIN
                 udtM.decUKIN = fncGet税抜額(udtM.decUKINS, gint端数処理, udtM.intBUMON, mudtKey.intS_DATE)
                 If gintHT売価税種別 = 1 Then
-                    udtM.decUKIN = decBDRITU
+                    udtM.decUKIN = decMEISAI_UKIN
                     udtM.decUKINS = fncGet税込額(udtM.decUKIN, gint端数処理, udtM.intBUMON, mudtKey.intS_DATE)
                 End If
             End If
@@ -313,11 +313,11 @@ Module mod仕入Mate2
                 udtM.decDKINS = fncGet税込額(udtM.decDKIN, gint端数処理, udtSYOHN.mintBUMON, gintPC処理日)
 
             End If
-            If decBDRITU > 0 Then
-                udtM.decUKINS = decBDRITU
+            If decMEISAI_UKIN > 0 Then
+                udtM.decUKINS = decMEISAI_UKIN
                 udtM.decUKIN = fncGet税抜額(udtM.decUKINS, gint端数処理, udtM.intBUMON, mudtKey.intS_DATE)
                 If gintHT売価税種別 = 1 Then
-                    udtM.decUKIN = decBDRITU
+                    udtM.decUKIN = decMEISAI_UKIN
                     udtM.decUKINS = fncGet税込額(udtM.decUKIN, gint端数処理, udtM.intBUMON, mudtKey.intS_DATE)
                 End If
             End If
@@ -335,9 +335,9 @@ Module mod仕入Mate2
                 udtM.decDKINS = fncGet税込額(udtM.decDKIN, gint端数処理, udtSYOHN.mintBUMON, gintPC処理日)
 
             End If
-            If decBDRITU > 0 Then
-                udtM.decUKINS = decBDRITU
-                udtM.decUKIN = decBDRITU
+            If decMEISAI_UKIN > 0 Then
+                udtM.decUKINS = decMEISAI_UKIN
+                udtM.decUKIN = decMEISAI_UKIN
             End If
         End If
 
@@ -422,13 +422,13 @@ Module mod仕入Mate2
             udtM.strCOLONAME = "" & udtSYOHN.mstrCOLOR
         Else
             strBuf = fncGetNM_MyTable(gdtbCOLOR, udtM.intCOLONO)
-            udtM.strCOLONAME = fncTrimByteSize(strBuf, intRowNum)
+            udtM.strCOLONAME = fncTrimByteSize(strBuf, int名称文字数)
         End If
         If gblnSizeNameType = True Then
             udtM.strSIZENAME = "" & udtSYOHN.mstrSSIZE
         Else
             strBuf = fncGetNM_MyTable(gdtbSIZE, udtM.intSIZENO)
-            udtM.strSIZENAME = fncTrimByteSize(strBuf, intRowNum)
+            udtM.strSIZENAME = fncTrimByteSize(strBuf, int名称文字数)
         End If
         '品番区分名称セット
         udtM.strHINKUBNNM = fncGet品番区分名称(udtM.intHINKUBN1, udtM.intHINKUBN2)
@@ -560,7 +560,7 @@ Module mod仕入Mate2
         Dim intRet As Integer
         Dim intSIIRE As Integer
         Dim intKUBN As Integer
-        Dim intRowNum As Integer
+        Dim int名称文字数 As Integer
         Dim blnRet As Boolean
 
         '初期化
@@ -571,23 +571,23 @@ Module mod仕入Mate2
         intRetCode = 0
         intTAXCOMP = 0
         intTAXKUBN = 0
-        intRowNum = 10                 '名称取得文字数
+        int名称文字数 = 10                 '名称取得文字数
         ' Only the first order detail (index 1) supplies product data; the JAN comes from column 4
         ' instead.
         udtM_HACY = objHACYU.mudtM(1)
 
         '1.0.7
-        Dim intSIIRE_OLD As Integer = 0
+        Dim intCYOUAI As Integer = 0
         intRet = 0
 
         Dim decHPRICE As Decimal = 0                         ''2.1.3
-        Dim decBDRITU As Decimal = 0                         ''2.1.3
+        Dim decMEISAI_UKIN As Decimal = 0                    ''2.1.3
 
         If IsNumeric(strRowData(HtFldNum.原価)) = True Then
             decHPRICE = CDec(strRowData(HtFldNum.原価))
         End If
         If IsNumeric(strRowData(HtFldNum.売価)) = True Then
-            decBDRITU = CDec(strRowData(HtFldNum.売価))
+            decMEISAI_UKIN = CDec(strRowData(HtFldNum.売価))
         End If
 
         '-----------------
@@ -600,15 +600,15 @@ Module mod仕入Mate2
         '-----------
 
         If Not String.IsNullOrWhiteSpace(strRowData(HtFldNum.帳合)) Then
-            intSIIRE_OLD = CInt(strRowData(HtFldNum.帳合))
+            intCYOUAI = CInt(strRowData(HtFldNum.帳合))
         End If
 
         If Not String.IsNullOrWhiteSpace(strRowData(HtFldNum.仕入)) Then
             intSIIRE = CInt(strRowData(HtFldNum.仕入))
         End If
 
-        If intSIIRE <> intSIIRE_OLD Then
-            If intSIIRE_OLD = 0 Then
+        If intSIIRE <> intCYOUAI Then
+            If intCYOUAI = 0 Then
                 If gblnErrOK Then
                     '読み飛ばさない。
                     intRet = -14
@@ -620,7 +620,7 @@ Module mod仕入Mate2
             Else
                 gobjSIIRE.mudtSIIRE = New clsSIIRE.mclsSIIRE.Data() {New clsSIIRE.mclsSIIRE.Data}      '20130310
                 gobjSIIRE.mudtSIIRE(0).mintKAISYA = gintIni会社
-                gobjSIIRE.mudtSIIRE(0).mintCD = intSIIRE_OLD
+                gobjSIIRE.mudtSIIRE(0).mintCD = intCYOUAI
                 blnRet = gobjSIIRE.fnc仕入先_get()
                 If blnRet = False Then
                     If gblnErrOK Then
@@ -672,7 +672,7 @@ Module mod仕入Mate2
             .intSIIRE = intSIIRE
             .intDDATE = CInt("20" & strRowData(HtFldNum.日付))
             .intDENP = CInt(strRowData(HtFldNum.汎用))
-            .intCYOUAI = intSIIRE_OLD
+            .intCYOUAI = intCYOUAI
 
         End With
         gobjSITZ.mlngTANTO = CLng(strRowData(HtFldNum.担当))
@@ -708,8 +708,8 @@ Module mod仕入Mate2
                 ' processing date.
                 udtM.decDKINS = fncGet税込額(udtM.decDKIN, gint端数処理, udtM.intBUMON, mudtKey.intDDATE)
             End If
-            If decBDRITU > 0 Then
-                udtM.decUKIN = decBDRITU
+            If decMEISAI_UKIN > 0 Then
+                udtM.decUKIN = decMEISAI_UKIN
                 udtM.decUKINS = fncGet税込額(udtM.decUKIN, gint端数処理, udtM.intBUMON, mudtKey.intS_DATE)
             End If
         ElseIf udtM.intTAXKUBN = 1 Then
@@ -717,8 +717,8 @@ Module mod仕入Mate2
                 udtM.decDKINS = decHPRICE
                 udtM.decDKIN = fncGet税抜額(udtM.decDKINS, gint端数処理, udtM.intBUMON, mudtKey.intDDATE)
             End If
-            If decBDRITU > 0 Then
-                udtM.decUKINS = decBDRITU
+            If decMEISAI_UKIN > 0 Then
+                udtM.decUKINS = decMEISAI_UKIN
                 udtM.decUKIN = fncGet税抜額(udtM.decUKINS, gint端数処理, udtM.intBUMON, mudtKey.intS_DATE)
             End If
         ElseIf udtM.intTAXKUBN = 2 Then
@@ -726,9 +726,9 @@ Module mod仕入Mate2
                 udtM.decDKINS = decHPRICE
                 udtM.decDKIN = decHPRICE
             End If
-            If decBDRITU > 0 Then
-                udtM.decUKINS = decBDRITU
-                udtM.decUKIN = decBDRITU
+            If decMEISAI_UKIN > 0 Then
+                udtM.decUKINS = decMEISAI_UKIN
+                udtM.decUKIN = decMEISAI_UKIN
             End If
         End If
         '----------------------------------------------
@@ -819,13 +819,13 @@ Module mod仕入Mate2
             udtM.strCOLONAME = "" & udtM_HACY.strCOLONAME
         Else
             strBuf = fncGetNM_MyTable(gdtbCOLOR, udtM.intCOLONO)
-            udtM.strCOLONAME = fncTrimByteSize(strBuf, intRowNum)
+            udtM.strCOLONAME = fncTrimByteSize(strBuf, int名称文字数)
         End If
         If gblnSizeNameType = True Then
             udtM.strSIZENAME = "" & udtM_HACY.strSIZENAME
         Else
             strBuf = fncGetNM_MyTable(gdtbSIZE, udtM.intSIZENO)
-            udtM.strSIZENAME = fncTrimByteSize(strBuf, intRowNum)
+            udtM.strSIZENAME = fncTrimByteSize(strBuf, int名称文字数)
         End If
         '品番区分名称セット
         udtM.strHINKUBNNM = fncGet品番区分名称(udtM.intHINKUBN1, udtM.intHINKUBN2)
@@ -925,14 +925,14 @@ Module mod仕入Mate2
         Dim udtB As New clsSITZ.ClsSITZ.Data_M
         Dim intS_ARY As Integer
         Dim intBuff As Integer
-        Dim intRowNum As Integer
+        Dim int名称文字数 As Integer
         Dim strBuff As String
 
         intBuff = 0
         intS_ARY = 0
         strBuff = ""
 
-        intRowNum = 10                 '名称取得文字数
+        int名称文字数 = 10                 '名称取得文字数
 
         'セット明細マスタ読込
         With gobjSETMF
@@ -1061,13 +1061,13 @@ Module mod仕入Mate2
                         .strCOLONAME = "" & gobjSYOHN.mudtSYOHN(0).mstrCOLOR
                     Else
                         strBuff = fncGetNM_MyTable(gdtbCOLOR, .intCOLONO)
-                        .strCOLONAME = fncTrimByteSize(strBuff, intRowNum)
+                        .strCOLONAME = fncTrimByteSize(strBuff, int名称文字数)
                     End If
                     If gblnSizeNameType = True Then
                         .strSIZENAME = "" & gobjSYOHN.mudtSYOHN(0).mstrSSIZE
                     Else
                         strBuff = fncGetNM_MyTable(gdtbSIZE, .intSIZENO)
-                        .strSIZENAME = fncTrimByteSize(strBuff, intRowNum)
+                        .strSIZENAME = fncTrimByteSize(strBuff, int名称文字数)
                     End If
                     '品番区分名称セット
                     .strHINKUBNNM = fncGet品番区分名称(.intHINKUBN1, .intHINKUBN2)
