@@ -39,7 +39,7 @@ Module mod返品
         Dim intSIIRE_Before As Integer
         Dim intCYOUAI As Integer
         Dim intWORK As Integer
-        Dim intSIREX_J As Integer
+        Dim intTAXCOMP_J As Integer
         Dim intSAXKUBN_J As Integer
         Dim intERR As Integer
 
@@ -47,7 +47,7 @@ Module mod返品
 
         intSIIRE_Before = 0
         intCYOUAI = 0
-        intSIREX_J = 0
+        intTAXCOMP_J = 0
         intSAXKUBN_J = 0
         decDKIN = 0
         decUKIN = 0
@@ -153,7 +153,7 @@ Module mod返品
         Else
 
             '仕入先（帳合先）を内部変数に格納
-            intSIREX_J = gobjSIIRE.mudtSIIRE(0).mintTAXCOMP
+            intTAXCOMP_J = gobjSIIRE.mudtSIIRE(0).mintTAXCOMP
             intSAXKUBN_J = gobjSIIRE.mudtSIIRE(0).mintTAXKUBN
 
             '小数点以下４桁表示対応
@@ -355,7 +355,7 @@ Module mod返品
         ' A totals row is built only for error-free rows with a nonzero quantity.
         If udtSITZ.intERR = 0 And udtSITZ.decKOSU <> 0 Then
             '合計行データを作成する
-            Call subAdd仕入合計(udtSITZ, udtSYOHN, intSIREX_J, intSAXKUBN_J, mudtKey.intDDATE)                           '仕入合計＋税率＋税額
+            Call subAdd仕入合計(udtSITZ, udtSYOHN, intTAXCOMP_J, intSAXKUBN_J, mudtKey.intDDATE)                           '仕入合計＋税率＋税額
         End If
 
         ' -11 comes from a failed set expansion; -12 to -14 only when gblnErrOK lets a lookup
