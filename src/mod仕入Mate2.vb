@@ -57,7 +57,7 @@ Module mod仕入Mate2
         Dim intRet As Integer
         Dim intSIIRE As Integer
         Dim intKUBN As Integer
-        Dim intRowNum As Integer
+        Dim int名称文字数 As Integer
         Dim blnRet As Boolean
 
         '初期化
@@ -70,45 +70,45 @@ Module mod仕入Mate2
         intTAXKUBN = 0
         ' Color and size names are cut to this length by fncTrimByteSize; product names are cut to
         ' 30.
-        intRowNum = 10                 '名称取得文字数
-        Dim intSIIRE_OLD As Integer = 0
+        int名称文字数 = 10                 '名称取得文字数
+        Dim intCYOUAI As Integer = 0
         intRet = 0
 
         Dim decHPRICE As Decimal = 0
-        Dim decBDRITU As Decimal = 0
+        Dim decMEISAI_UKIN As Decimal = 0
 
         ' A blank or non-numeric price column leaves 0. Only values above 0 replace master prices,
         ' so 0 or a negative value in the handheld keeps the master price.
-        If IsNumeric(strRowData(11)) = True Then
-            decHPRICE = CDec(strRowData(11))
+        If IsNumeric(strRowData(HtFldNum.原価)) = True Then
+            decHPRICE = CDec(strRowData(HtFldNum.原価))
         End If
-        If IsNumeric(strRowData(12)) = True Then
-            decBDRITU = CDec(strRowData(12))
+        If IsNumeric(strRowData(HtFldNum.売価)) = True Then
+            decMEISAI_UKIN = CDec(strRowData(HtFldNum.売価))
         End If
 
         '-----------------
         '取引区分
         '-----------------
-        If strRowData(0) = "23" Then
+        If strRowData(HtFldNum.区分) = "23" Then
             ' Transaction code "23" gives slip class 11; every other code gives 1.
             intKUBN = 11
         End If
 
         '-----------
 
-        If Not String.IsNullOrWhiteSpace(strRowData(10)) Then
+        If Not String.IsNullOrWhiteSpace(strRowData(HtFldNum.帳合)) Then
             ' CInt throws on a nonblank non-numeric value. A blank column leaves 0.
-            intSIIRE_OLD = CInt(strRowData(10))
+            intCYOUAI = CInt(strRowData(HtFldNum.帳合))
         End If
 
-        If Not String.IsNullOrWhiteSpace(strRowData(9)) Then
-            intSIIRE = CInt(strRowData(9))
+        If Not String.IsNullOrWhiteSpace(strRowData(HtFldNum.仕入)) Then
+            intSIIRE = CInt(strRowData(HtFldNum.仕入))
         End If
 
         ' When column 9 and column 10 differ, column 10 (帳合先) must be nonblank and found in the
         ' supplier master. Otherwise the result is -14 with gblnErrOK, or -4 without it.
-        If intSIIRE <> intSIIRE_OLD Then
-            If intSIIRE_OLD = 0 Then
+        If intSIIRE <> intCYOUAI Then
+            If intCYOUAI = 0 Then
                 If gblnErrOK Then
                     '読み飛ばさない。
                     intRet = -14
@@ -120,7 +120,7 @@ Module mod仕入Mate2
             Else
                 gobjSIIRE.mudtSIIRE = New clsSIIRE.mclsSIIRE.Data() {New clsSIIRE.mclsSIIRE.Data}      '20130310
                 gobjSIIRE.mudtSIIRE(0).mintKAISYA = gintIni会社
-                gobjSIIRE.mudtSIIRE(0).mintCD = intSIIRE_OLD
+                gobjSIIRE.mudtSIIRE(0).mintCD = intCYOUAI
                 blnRet = gobjSIIRE.fnc仕入先_get()
                 If blnRet = False Then
                     If gblnErrOK Then
@@ -165,7 +165,7 @@ Module mod仕入Mate2
             ' With gint帳合先Type = 1, the 帳合先 written to the key comes from the supplier master and
             ' replaces column 10.
             If gint帳合先Type = 1 Then
-                intSIIRE_OLD = gobjSIIRE.mudtSIIRE(0).mintCYOUAI
+                intCYOUAI = gobjSIIRE.mudtSIIRE(0).mintCYOUAI
             End If
         End If
 
@@ -203,16 +203,16 @@ Module mod仕入Mate2
             .intS_DATE = gintPC処理日
             ' Columns 1, 3, 5, 6 and 8 are converted without checks, so a blank or non-numeric
             ' value throws instead of returning an error code.
-            .intTENPO = CInt(strRowData(1))
+            .intTENPO = CInt(strRowData(HtFldNum.店番))
             .intKUBN = intKUBN
             .intSIIRE = intSIIRE
             ' "20" is prepended to column 6, so that column carries a date without its century.
-            .intDDATE = CInt("20" & strRowData(6))
-            .intDENP = CInt(strRowData(3))
-            .intCYOUAI = intSIIRE_OLD
+            .intDDATE = CInt("20" & strRowData(HtFldNum.日付))
+            .intDENP = CInt(strRowData(HtFldNum.汎用))
+            .intCYOUAI = intCYOUAI
 
         End With
-        gobjSITZ.mlngTANTO = CLng(strRowData(8))
+        gobjSITZ.mlngTANTO = CLng(strRowData(HtFldNum.担当))
 
         '---------
         '仕入明細
@@ -235,7 +235,7 @@ Module mod仕入Mate2
         '2:非課税
 
 
-        udtM.decKOSU = CDec(strRowData(5))
+        udtM.decKOSU = CDec(strRowData(HtFldNum.数量))
         '歩積(円/ｹｰｽ)
         udtM.decBUDUMI_P = udtSYOHN.mdecBUDUMI_P
         '売歩積(%)
@@ -293,11 +293,11 @@ Module mod仕入Mate2
             ' The handheld selling price is taken as tax-included. With gintHT売価税種別 = 1 it is
             ' taken as tax-excluded instead, and the second pair of assignments overrides the
             ' first.
-            If decBDRITU > 0 Then
-                udtM.decUKINS = decBDRITU
+            If decMEISAI_UKIN > 0 Then
+                udtM.decUKINS = decMEISAI_UKIN
                 udtM.decUKIN = fncGet税抜額(udtM.decUKINS, gint端数処理, udtM.intBUMON, mudtKey.intS_DATE)
                 If gintHT売価税種別 = 1 Then
-                    udtM.decUKIN = decBDRITU
+                    udtM.decUKIN = decMEISAI_UKIN
                     udtM.decUKINS = fncGet税込額(udtM.decUKIN, gint端数処理, udtM.intBUMON, mudtKey.intS_DATE)
                 End If
             End If
@@ -313,11 +313,11 @@ Module mod仕入Mate2
                 udtM.decDKINS = fncGet税込額(udtM.decDKIN, gint端数処理, udtSYOHN.mintBUMON, gintPC処理日)
 
             End If
-            If decBDRITU > 0 Then
-                udtM.decUKINS = decBDRITU
+            If decMEISAI_UKIN > 0 Then
+                udtM.decUKINS = decMEISAI_UKIN
                 udtM.decUKIN = fncGet税抜額(udtM.decUKINS, gint端数処理, udtM.intBUMON, mudtKey.intS_DATE)
                 If gintHT売価税種別 = 1 Then
-                    udtM.decUKIN = decBDRITU
+                    udtM.decUKIN = decMEISAI_UKIN
                     udtM.decUKINS = fncGet税込額(udtM.decUKIN, gint端数処理, udtM.intBUMON, mudtKey.intS_DATE)
                 End If
             End If
@@ -335,9 +335,9 @@ Module mod仕入Mate2
                 udtM.decDKINS = fncGet税込額(udtM.decDKIN, gint端数処理, udtSYOHN.mintBUMON, gintPC処理日)
 
             End If
-            If decBDRITU > 0 Then
-                udtM.decUKINS = decBDRITU
-                udtM.decUKIN = decBDRITU
+            If decMEISAI_UKIN > 0 Then
+                udtM.decUKINS = decMEISAI_UKIN
+                udtM.decUKIN = decMEISAI_UKIN
             End If
         End If
 
@@ -422,13 +422,13 @@ Module mod仕入Mate2
             udtM.strCOLONAME = "" & udtSYOHN.mstrCOLOR
         Else
             strBuf = fncGetNM_MyTable(gdtbCOLOR, udtM.intCOLONO)
-            udtM.strCOLONAME = fncTrimByteSize(strBuf, intRowNum)
+            udtM.strCOLONAME = fncTrimByteSize(strBuf, int名称文字数)
         End If
         If gblnSizeNameType = True Then
             udtM.strSIZENAME = "" & udtSYOHN.mstrSSIZE
         Else
             strBuf = fncGetNM_MyTable(gdtbSIZE, udtM.intSIZENO)
-            udtM.strSIZENAME = fncTrimByteSize(strBuf, intRowNum)
+            udtM.strSIZENAME = fncTrimByteSize(strBuf, int名称文字数)
         End If
         '品番区分名称セット
         udtM.strHINKUBNNM = fncGet品番区分名称(udtM.intHINKUBN1, udtM.intHINKUBN2)
@@ -560,7 +560,7 @@ Module mod仕入Mate2
         Dim intRet As Integer
         Dim intSIIRE As Integer
         Dim intKUBN As Integer
-        Dim intRowNum As Integer
+        Dim int名称文字数 As Integer
         Dim blnRet As Boolean
 
         '初期化
@@ -571,44 +571,44 @@ Module mod仕入Mate2
         intRetCode = 0
         intTAXCOMP = 0
         intTAXKUBN = 0
-        intRowNum = 10                 '名称取得文字数
+        int名称文字数 = 10                 '名称取得文字数
         ' Only the first order detail (index 1) supplies product data; the JAN comes from column 4
         ' instead.
         udtM_HACY = objHACYU.mudtM(1)
 
         '1.0.7
-        Dim intSIIRE_OLD As Integer = 0
+        Dim intCYOUAI As Integer = 0
         intRet = 0
 
         Dim decHPRICE As Decimal = 0                         ''2.1.3
-        Dim decBDRITU As Decimal = 0                         ''2.1.3
+        Dim decMEISAI_UKIN As Decimal = 0                    ''2.1.3
 
-        If IsNumeric(strRowData(11)) = True Then
-            decHPRICE = CDec(strRowData(11))
+        If IsNumeric(strRowData(HtFldNum.原価)) = True Then
+            decHPRICE = CDec(strRowData(HtFldNum.原価))
         End If
-        If IsNumeric(strRowData(12)) = True Then
-            decBDRITU = CDec(strRowData(12))
+        If IsNumeric(strRowData(HtFldNum.売価)) = True Then
+            decMEISAI_UKIN = CDec(strRowData(HtFldNum.売価))
         End If
 
         '-----------------
         '取引区分
         '-----------------
-        If strRowData(0) = "23" Then
+        If strRowData(HtFldNum.区分) = "23" Then
             intKUBN = 11
         End If
 
         '-----------
 
-        If Not String.IsNullOrWhiteSpace(strRowData(10)) Then
-            intSIIRE_OLD = CInt(strRowData(10))
+        If Not String.IsNullOrWhiteSpace(strRowData(HtFldNum.帳合)) Then
+            intCYOUAI = CInt(strRowData(HtFldNum.帳合))
         End If
 
-        If Not String.IsNullOrWhiteSpace(strRowData(9)) Then
-            intSIIRE = CInt(strRowData(9))
+        If Not String.IsNullOrWhiteSpace(strRowData(HtFldNum.仕入)) Then
+            intSIIRE = CInt(strRowData(HtFldNum.仕入))
         End If
 
-        If intSIIRE <> intSIIRE_OLD Then
-            If intSIIRE_OLD = 0 Then
+        If intSIIRE <> intCYOUAI Then
+            If intCYOUAI = 0 Then
                 If gblnErrOK Then
                     '読み飛ばさない。
                     intRet = -14
@@ -620,7 +620,7 @@ Module mod仕入Mate2
             Else
                 gobjSIIRE.mudtSIIRE = New clsSIIRE.mclsSIIRE.Data() {New clsSIIRE.mclsSIIRE.Data}      '20130310
                 gobjSIIRE.mudtSIIRE(0).mintKAISYA = gintIni会社
-                gobjSIIRE.mudtSIIRE(0).mintCD = intSIIRE_OLD
+                gobjSIIRE.mudtSIIRE(0).mintCD = intCYOUAI
                 blnRet = gobjSIIRE.fnc仕入先_get()
                 If blnRet = False Then
                     If gblnErrOK Then
@@ -667,15 +667,15 @@ Module mod仕入Mate2
         With mudtKey
 
             .intS_DATE = gintPC処理日
-            .intTENPO = CInt(strRowData(1))
+            .intTENPO = CInt(strRowData(HtFldNum.店番))
             .intKUBN = intKUBN
             .intSIIRE = intSIIRE
-            .intDDATE = CInt("20" & strRowData(6))
-            .intDENP = CInt(strRowData(3))
-            .intCYOUAI = intSIIRE_OLD
+            .intDDATE = CInt("20" & strRowData(HtFldNum.日付))
+            .intDENP = CInt(strRowData(HtFldNum.汎用))
+            .intCYOUAI = intCYOUAI
 
         End With
-        gobjSITZ.mlngTANTO = CLng(strRowData(8))
+        gobjSITZ.mlngTANTO = CLng(strRowData(HtFldNum.担当))
 
         '---------
         '仕入明細
@@ -687,14 +687,14 @@ Module mod仕入Mate2
         udtM.lngTANTO = gobjSITZ.mlngTANTO
         udtM.intMAKER = udtM_HACY.intMAKER
         udtM.intBUMON = udtM_HACY.intBUMON                    '1.0.7
-        udtM.lngJAN = CLng(strRowData(4))
+        udtM.lngJAN = CLng(strRowData(HtFldNum.商品))
 
         udtM.intTOKUBAI = udtM_HACY.intTOKUBAI
         udtM.intHAHOU = udtM_HACY.intHAHOU
         udtM.intITAK = udtM_HACY.intITAK
         udtM.intTAXKUBN = udtM_HACY.intTAXKUBN
 
-        udtM.decKOSU = CDec(strRowData(5))
+        udtM.decKOSU = CDec(strRowData(HtFldNum.数量))
         udtM.decDKIN = udtM_HACY.decDKIN
         udtM.decDKINS = udtM_HACY.decDKINS
         udtM.decUKIN = udtM_HACY.decUKIN
@@ -708,8 +708,8 @@ Module mod仕入Mate2
                 ' processing date.
                 udtM.decDKINS = fncGet税込額(udtM.decDKIN, gint端数処理, udtM.intBUMON, mudtKey.intDDATE)
             End If
-            If decBDRITU > 0 Then
-                udtM.decUKIN = decBDRITU
+            If decMEISAI_UKIN > 0 Then
+                udtM.decUKIN = decMEISAI_UKIN
                 udtM.decUKINS = fncGet税込額(udtM.decUKIN, gint端数処理, udtM.intBUMON, mudtKey.intS_DATE)
             End If
         ElseIf udtM.intTAXKUBN = 1 Then
@@ -717,8 +717,8 @@ Module mod仕入Mate2
                 udtM.decDKINS = decHPRICE
                 udtM.decDKIN = fncGet税抜額(udtM.decDKINS, gint端数処理, udtM.intBUMON, mudtKey.intDDATE)
             End If
-            If decBDRITU > 0 Then
-                udtM.decUKINS = decBDRITU
+            If decMEISAI_UKIN > 0 Then
+                udtM.decUKINS = decMEISAI_UKIN
                 udtM.decUKIN = fncGet税抜額(udtM.decUKINS, gint端数処理, udtM.intBUMON, mudtKey.intS_DATE)
             End If
         ElseIf udtM.intTAXKUBN = 2 Then
@@ -726,9 +726,9 @@ Module mod仕入Mate2
                 udtM.decDKINS = decHPRICE
                 udtM.decDKIN = decHPRICE
             End If
-            If decBDRITU > 0 Then
-                udtM.decUKINS = decBDRITU
-                udtM.decUKIN = decBDRITU
+            If decMEISAI_UKIN > 0 Then
+                udtM.decUKINS = decMEISAI_UKIN
+                udtM.decUKIN = decMEISAI_UKIN
             End If
         End If
         '----------------------------------------------
@@ -819,13 +819,13 @@ Module mod仕入Mate2
             udtM.strCOLONAME = "" & udtM_HACY.strCOLONAME
         Else
             strBuf = fncGetNM_MyTable(gdtbCOLOR, udtM.intCOLONO)
-            udtM.strCOLONAME = fncTrimByteSize(strBuf, intRowNum)
+            udtM.strCOLONAME = fncTrimByteSize(strBuf, int名称文字数)
         End If
         If gblnSizeNameType = True Then
             udtM.strSIZENAME = "" & udtM_HACY.strSIZENAME
         Else
             strBuf = fncGetNM_MyTable(gdtbSIZE, udtM.intSIZENO)
-            udtM.strSIZENAME = fncTrimByteSize(strBuf, intRowNum)
+            udtM.strSIZENAME = fncTrimByteSize(strBuf, int名称文字数)
         End If
         '品番区分名称セット
         udtM.strHINKUBNNM = fncGet品番区分名称(udtM.intHINKUBN1, udtM.intHINKUBN2)
@@ -925,14 +925,14 @@ Module mod仕入Mate2
         Dim udtB As New clsSITZ.ClsSITZ.Data_M
         Dim intS_ARY As Integer
         Dim intBuff As Integer
-        Dim intRowNum As Integer
+        Dim int名称文字数 As Integer
         Dim strBuff As String
 
         intBuff = 0
         intS_ARY = 0
         strBuff = ""
 
-        intRowNum = 10                 '名称取得文字数
+        int名称文字数 = 10                 '名称取得文字数
 
         'セット明細マスタ読込
         With gobjSETMF
@@ -1061,13 +1061,13 @@ Module mod仕入Mate2
                         .strCOLONAME = "" & gobjSYOHN.mudtSYOHN(0).mstrCOLOR
                     Else
                         strBuff = fncGetNM_MyTable(gdtbCOLOR, .intCOLONO)
-                        .strCOLONAME = fncTrimByteSize(strBuff, intRowNum)
+                        .strCOLONAME = fncTrimByteSize(strBuff, int名称文字数)
                     End If
                     If gblnSizeNameType = True Then
                         .strSIZENAME = "" & gobjSYOHN.mudtSYOHN(0).mstrSSIZE
                     Else
                         strBuff = fncGetNM_MyTable(gdtbSIZE, .intSIZENO)
-                        .strSIZENAME = fncTrimByteSize(strBuff, intRowNum)
+                        .strSIZENAME = fncTrimByteSize(strBuff, int名称文字数)
                     End If
                     '品番区分名称セット
                     .strHINKUBNNM = fncGet品番区分名称(.intHINKUBN1, .intHINKUBN2)
