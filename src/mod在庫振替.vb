@@ -24,8 +24,8 @@ Module mod在庫振替
         Dim intSU As Decimal = 0
         ' A non-numeric count is treated as zero. A zero count writes nothing and does not advance
         ' the line counter.
-        If IsNumeric(strRowData(5)) = True Then             'SUって数字入ってなくても被害がなくなったので（CDec便利）
-            intSU = CDec(strRowData(5))
+        If IsNumeric(strRowData(HtFldNum.数量)) = True Then             'SUって数字入ってなくても被害がなくなったので（CDec便利）
+            intSU = CDec(strRowData(HtFldNum.数量))
         End If
         If intSU = 0 Then Return 0                          '個数ゼロなら、何もしない(追加も)
 
@@ -34,10 +34,10 @@ Module mod在庫振替
         '// 商品マスタから、変更前（元）の値（原・売価）を取得。（DaKIN,uKIN）
         With gobjSYOHN.mudtSYOHN(0)                         '//  補足：商品マスタ読込
             .mintKAISYA = gintIni会社
-            .mintTENPO = CInt(strRowData(1))
+            .mintTENPO = CInt(strRowData(HtFldNum.店番))
             ' The product code is the 13 characters after the first character of field 13. A
             ' shorter field throws.
-            .mlngCD = CLng(strRowData(13).Substring(1, 13))
+            .mlngCD = CLng(strRowData(HtFldNum.部門FLG).Substring(1, 13))
             blnDB = gobjSYOHN.fnc商品_get()
             ' A product missing from the master is still transferred. The master buffer gets
             ' delete date 99999999, which goes into the second row.
@@ -80,7 +80,7 @@ Module mod在庫振替
                 mintKey済Seq = gint在庫振替Seq
                 key.intKAISYA = gintIni会社
                 key.intS_DATE = gintPC処理日
-                key.intTENPO = CInt(strRowData(1))
+                key.intTENPO = CInt(strRowData(HtFldNum.店番))
                 key.intATEN = key.intTENPO
                 key.intKUBN = 0
                 key.intDDATE = gintPC処理日

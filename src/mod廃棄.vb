@@ -39,25 +39,25 @@ Module mod廃棄
         mudtKey.intS_DATE = gintPC処理日
 
         '伝票Keyに「店舗」：ＣＳＶ店舗、「相手店舗」：ＣＳＶ店舗 を設定
-        mudtKey.intTENPO = CInt(strRowData(1))
-        mudtKey.intATEN = CInt(strRowData(1))
+        mudtKey.intTENPO = CInt(strRowData(HtFldNum.店番))
+        mudtKey.intATEN = CInt(strRowData(HtFldNum.店番))
 
         '伝票Keyのその他のフィールドに値を設定
         mudtKey.intKUBN = intKUBN           '区分
         ' The six-digit CSV date gets "20" in front to make eight digits. CInt throws if the
         ' column is not numeric.
-        mudtKey.intDDATE = CInt("20" & strRowData(6)) 'デリバリ－日付
+        mudtKey.intDDATE = CInt("20" & strRowData(HtFldNum.日付)) 'デリバリ－日付
         mudtKey.intDENP = 0                 '伝票№
 
         'ヘッダー項目に値を設定
-        gobjIDOTZ.mlngTANTO = CLng(strRowData(8))
+        gobjIDOTZ.mlngTANTO = CLng(strRowData(HtFldNum.担当))
 
         '明細へ代入
         udtM.intLine = mlstM.Count + 1
         udtM.intMKUBN = udtSYOHN.mintSETKUB
         udtM.intGYO = int行番号
         udtM.intBGYO = 0
-        udtM.lngTANTO = CLng(strRowData(8))
+        udtM.lngTANTO = CLng(strRowData(HtFldNum.担当))
         udtM.intSIIRE = udtSYOHN.mintSIIRE
         udtM.intMAKER = udtSYOHN.mintMAKER
         udtM.intBUMON = udtSYOHN.mintBUMON

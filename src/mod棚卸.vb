@@ -55,12 +55,12 @@ Module mod棚卸
         Dim decUKIN As Decimal = 0    '打消時売単価
         ' A blank or non-numeric price stays 0, which means no override of the product master
         ' price below.
-        If IsNumeric(strRowData(11)) = True Then    'IsNumericでチェック
-            decDKIN = CDec(strRowData(11))
+        If IsNumeric(strRowData(HtFldNum.原価)) = True Then    'IsNumericでチェック
+            decDKIN = CDec(strRowData(HtFldNum.原価))
         End If
 
-        If IsNumeric(strRowData(12)) = True Then    'IsNumericでチェック
-            decUKIN = CDec(strRowData(12))
+        If IsNumeric(strRowData(HtFldNum.売価)) = True Then    'IsNumericでチェック
+            decUKIN = CDec(strRowData(HtFldNum.売価))
         End If
         '2011/07/29 Add End
 
@@ -68,9 +68,9 @@ Module mod棚卸
         mudtKey.intKAISYA = gintIni会社
         ' The slip key is overwritten on every row, so the slip takes the store and terminal
         ' values of its last row; a non-numeric store code makes CInt throw.
-        mudtKey.intTENPO = CInt(strRowData(1))
-        If IsNumeric(strRowData(2)) Then
-            mudtKey.intHTNO = CInt(strRowData(2))
+        mudtKey.intTENPO = CInt(strRowData(HtFldNum.店番))
+        If IsNumeric(strRowData(HtFldNum.号機)) Then
+            mudtKey.intHTNO = CInt(strRowData(HtFldNum.号機))
         Else
             ' A blank or non-numeric terminal number defaults to 1.
             mudtKey.intHTNO = 1         '2011/09/29 Add
@@ -78,7 +78,7 @@ Module mod棚卸
         mudtKey.intDENP = 0
         mudtKey.intKUBN = intSKUBN
         ' The person in charge is also overwritten per row, so the last row's value wins.
-        gobjTNATZ.mlngTANTO = CLng(strRowData(8))
+        gobjTNATZ.mlngTANTO = CLng(strRowData(HtFldNum.担当))
 
         '----------------------------------------
         '明細用項目の設定
@@ -90,20 +90,20 @@ Module mod棚卸
         udtM.intSDATE = gintPC処理日
         ' Accepts HHMMSS or HHMM, padding the latter with seconds: "0930" becomes 93000. Any other
         ' length leaves the time at 0.
-        If strRowData(7).Length = 6 Then
-            udtM.intSTIME = CInt(strRowData(7))
-        ElseIf strRowData(7).Length = 4 Then
-            udtM.intSTIME = CInt(strRowData(7) & "00")
+        If strRowData(HtFldNum.時刻).Length = 6 Then
+            udtM.intSTIME = CInt(strRowData(HtFldNum.時刻))
+        ElseIf strRowData(HtFldNum.時刻).Length = 4 Then
+            udtM.intSTIME = CInt(strRowData(HtFldNum.時刻) & "00")
         End If
-        udtM.intTANA = CInt(strRowData(3))
-        udtM.lngTANTO = CLng(strRowData(8))
+        udtM.intTANA = CInt(strRowData(HtFldNum.汎用))
+        udtM.lngTANTO = CLng(strRowData(HtFldNum.担当))
         udtM.intSIIRE = udtSYOHN.mintSIIRE
         udtM.intMAKER = udtSYOHN.mintMAKER
         udtM.intBUMON = udtSYOHN.mintBUMON
         udtM.lngJAN = udtSYOHN.mlngCD
         udtM.intITAK = udtSYOHN.mintITAK
         udtM.intTAXKUBN = udtSYOHN.mintSIRTAX
-        udtM.decKOSU = CDec(strRowData(5))   '2011/04/05
+        udtM.decKOSU = CDec(strRowData(HtFldNum.数量))   '2011/04/05
 
         '金額の設定----------------------------------------
         '原単価

@@ -42,24 +42,24 @@ Module mod発注
         msg = ""
 
         '原価・売価の設定
-        If IsNumeric(strRowData(11)) Then '厳密な書式チェック
-            decDKIN = CDec(strRowData(11))
+        If IsNumeric(strRowData(HtFldNum.原価)) Then '厳密な書式チェック
+            decDKIN = CDec(strRowData(HtFldNum.原価))
         End If
-        If IsNumeric(strRowData(12)) Then '厳密な書式チェック
-            decUKIN = CDec(strRowData(12))
+        If IsNumeric(strRowData(HtFldNum.売価)) Then '厳密な書式チェック
+            decUKIN = CDec(strRowData(HtFldNum.売価))
         End If
 
         '仕入先の設定
         If gintDataKeta >= 86 Then
-            If Val(strRowData(9)) > 0 Then
-                intSIIRE = CInt(strRowData(9))
+            If Val(strRowData(HtFldNum.仕入)) > 0 Then
+                intSIIRE = CInt(strRowData(HtFldNum.仕入))
             End If
         End If
 
         If gintDataKeta >= 99 Then
             ' This skips the first character and takes 13. Field 13 must therefore be at least 14
             ' characters long.
-            msg = strRowData(13).Substring(1, 13)
+            msg = strRowData(HtFldNum.部門FLG).Substring(1, 13)
         End If
 
         '仕入先マスタを検索し納品日を取得する。
@@ -77,10 +77,10 @@ Module mod発注
         End If
 
         '納品日、支払日を設定　※（支払日が納品日となる）　
-        If IsNumeric(strRowData(3)) Then
+        If IsNumeric(strRowData(HtFldNum.汎用)) Then
             ' A six-digit yyMMdd value plus 20000000 gives yyyyMMdd. The supplier's delivery cycle
             ' is used only when this field is not numeric.
-            intNOHDATE = CInt(strRowData(3)) + 20000000
+            intNOHDATE = CInt(strRowData(HtFldNum.汎用)) + 20000000
         Else
             If blnRtn Then
                 intNOHDATE = fncGet納品日(gobjSIIRE.mudtSIIRE(0))  '納品日取得後の戻り値
@@ -90,7 +90,7 @@ Module mod発注
         '商品保留マスタから発注停止区分が許可でなければエラーメッセージを出力
         gobjSYOHN_H.mudtSYOHN_H = New clsSYOHN_H.mclsSYOHN_H.Data(0) {}
         gobjSYOHN_H.mudtSYOHN_H(0).mintKAISYA = gintIni会社
-        gobjSYOHN_H.mudtSYOHN_H(0).mintTENPO = CInt(strRowData(1))
+        gobjSYOHN_H.mudtSYOHN_H(0).mintTENPO = CInt(strRowData(HtFldNum.店番))
         gobjSYOHN_H.mudtSYOHN_H(0).mlngCD = udtSYOHN.mlngCD
         ' A lock value of 1 looks up the store-0 hold record instead of the per-store one.
         If gintSyohnTenpoLock = 1 Then
@@ -112,7 +112,7 @@ Module mod発注
             strErr += "　／部門未登録"
         End If
 
-        decSUU = CDec(strRowData(5))
+        decSUU = CDec(strRowData(HtFldNum.数量))
         ' The range check applies only when at least one of the minimum or maximum is set. A
         ' maximum of 0 means no maximum.
         If gblnCheck発注範囲 = True AndAlso
@@ -142,17 +142,17 @@ Module mod発注
         With gobjHACF.mudtM(1)
 
             .intKAISYA = gintIni会社
-            .intTENPO = CInt(strRowData(1)) '店舗CD
+            .intTENPO = CInt(strRowData(HtFldNum.店番)) '店舗CD
             .intSDATE = gintPC処理日
             .intNDATE = intNOHDATE  '納品日
-            .intHDATE = CInt("20" & strRowData(6))  '発生日
-            .lngJAN = CLng(strRowData(4))  'JANコード
+            .intHDATE = CInt("20" & strRowData(HtFldNum.日付))  '発生日
+            .lngJAN = CLng(strRowData(HtFldNum.商品))  'JANコード
             .strJANNM = udtSYOHN.mstrNM  '商品名
             .intBUNRI = gobjBUMON.mudtBUMON(0).mintGRUP   '分類
             .intBUMON = udtSYOHN.mintBUMON  '部門
             .intSIIRE = intSIIRE  '仕入先
             .strSIIRENM = gobjSIIRE.mudtSIIRE(0).mstrNM  '仕入れ先名
-            .lngTANTO = CLng(strRowData(8))  '担当者
+            .lngTANTO = CLng(strRowData(HtFldNum.担当))  '担当者
             .intKUBN = 0  '区分(1:取消) 0
             .intHAHOU = gobjSIIRE.mudtSIIRE(0).mintHAHOU   '発注方法
             .intIKUBN = udtSYOHN.mintITAK
@@ -196,12 +196,12 @@ Module mod発注
             .decDKINS = udtSYOHN.mdecDKINS '原価(税込)
             '↑HACMFのデータの更新
 
-            .decKOSU = CDec(strRowData(5))  '数量
+            .decKOSU = CDec(strRowData(HtFldNum.数量))  '数量
             .intKOSI = 0  '個数
             .strMEMO1 = msg 'メモ
             .strMEMO2 = " "
-            If IsNumeric(strRowData(2)) Then
-                .intHTNO = CInt(strRowData(2))  '発注端末番号　仮置
+            If IsNumeric(strRowData(HtFldNum.号機)) Then
+                .intHTNO = CInt(strRowData(HtFldNum.号機))  '発注端末番号　仮置
             Else
                 .intHTNO = 1
             End If
@@ -214,7 +214,7 @@ Module mod発注
         With gobjHACF
             .mintM_udt_Max = 1
             .mintKaisya = gintIni会社
-            .mlngTANTO = CLng(strRowData(8))
+            .mlngTANTO = CLng(strRowData(HtFldNum.担当))
             .mintTNMTNO = gintIni端末  '伝送時の端末番号(呼び出し元の端末とする)
             .mstrPGMID = gstrPGMID    'プログラムID
         End With

@@ -36,19 +36,19 @@ Module mod移動
         decSDKIN = 0
         decUKIN = 0
         ' Non-numeric price fields leave 0, which keeps the master prices.
-        If IsNumeric(strRowData(11)) Then
-            decSDKIN = strRowData(11)
+        If IsNumeric(strRowData(HtFldNum.原価)) Then
+            decSDKIN = strRowData(HtFldNum.原価)
         End If
-        If IsNumeric(strRowData(12)) Then
-            decUKIN = strRowData(12)
+        If IsNumeric(strRowData(HtFldNum.売価)) Then
+            decUKIN = strRowData(HtFldNum.売価)
         End If
 
         ' Field 3 holds the receiving shop in its first 4 characters and the shipping shop in the
         ' next 4. For example, "00120034" gives 12 and 34. The field must have at least 8
         ' characters.
-        int入庫店 = strRowData(3).Substring(0, 4)
-        int出庫店 = strRowData(3).Substring(4, 4)
-        If strRowData(0) = "40" Then
+        int入庫店 = strRowData(HtFldNum.汎用).Substring(0, 4)
+        int出庫店 = strRowData(HtFldNum.汎用).Substring(4, 4)
+        If strRowData(HtFldNum.区分) = "40" Then
             int転区分 = 1
         Else
             int転区分 = 1
@@ -63,17 +63,17 @@ Module mod移動
         mudtKey.intATEN = int出庫店
         mudtKey.intKUBN = int転区分
         ' Prefixing "20" turns the six-digit field into an eight-digit year-first value.
-        mudtKey.intDDATE = CInt("20" & strRowData(6))
+        mudtKey.intDDATE = CInt("20" & strRowData(HtFldNum.日付))
         mudtKey.intDENP = 0
 
-        gobjIDOTZ.mlngTANTO = CLng(strRowData(8))
+        gobjIDOTZ.mlngTANTO = CLng(strRowData(HtFldNum.担当))
 
         ' Zero-quantity rows are never added, so line numbers stay consecutive within the slip.
         udtM.intLine = mlstM.Count + 1
         udtM.intMKUBN = udtSYOHN.mintSETKUB
         udtM.intGYO = int行番号
         udtM.intBGYO = 0
-        udtM.lngTANTO = CLng(strRowData(8))
+        udtM.lngTANTO = CLng(strRowData(HtFldNum.担当))
         udtM.intSIIRE = udtSYOHN.mintSIIRE
         udtM.intMAKER = udtSYOHN.mintMAKER
         udtM.intBUMON = udtSYOHN.mintBUMON
@@ -82,7 +82,7 @@ Module mod移動
         udtM.intITAK = udtSYOHN.mintITAK
         udtM.intTAXKUBN = udtSYOHN.mintSIRTAX
 
-        udtM.decKOSU = strRowData(5)
+        udtM.decKOSU = strRowData(HtFldNum.数量)
         udtM.decBUDUMI_P = udtSYOHN.mdecBUDUMI_P
         udtM.decBUDUMI_PKIN = udtSYOHN.mdecBUDUMI_PKIN
         udtM.decBUDUMI_KIN = udtSYOHN.mdecBUDUMI_KIN
