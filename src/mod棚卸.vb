@@ -434,8 +434,8 @@ Module mod棚卸
         Dim intRetryCount As Integer
         ' Arrays are sized one larger than the lists and filled from index 1, so index 0 stays
         ' empty and the Max values below equal the line counts.
-        ReDim gobjTNATZ.mudtM(CInt(mlstM.Count))
-        ReDim gobjTNATZ.mudtMB(CInt(mlstBara.Count))
+        ReDim gobjTNATZ.mudtM(mlstM.Count)
+        ReDim gobjTNATZ.mudtMB(mlstBara.Count)
         mlstM.CopyTo(gobjTNATZ.mudtM, 1)
         mlstBara.CopyTo(gobjTNATZ.mudtMB, 1)
 
