@@ -21,13 +21,13 @@ Module mod在庫振替
         fncAdd在庫振替 = 0
         Dim mudtSyohn As clsSYOHN.mclsSYOHN.Data = udtSyohn
 
-        Dim intSU As Decimal = 0
+        Dim decSU As Decimal = 0
         ' A non-numeric count is treated as zero. A zero count writes nothing and does not advance
         ' the line counter.
         If IsNumeric(strRowData(HtFldNum.数量)) = True Then             'SUって数字入ってなくても被害がなくなったので（CDec便利）
-            intSU = CDec(strRowData(HtFldNum.数量))
+            decSU = CDec(strRowData(HtFldNum.数量))
         End If
-        If intSU = 0 Then Return 0                          '個数ゼロなら、何もしない(追加も)
+        If decSU = 0 Then Return 0                          '個数ゼロなら、何もしない(追加も)
 
         Dim key As New clsIDOT.ClsIDOT.Data_Key
 
@@ -66,11 +66,11 @@ Module mod在庫振替
         ' Kind 11 is built from the passed record and kind 12 from the master buffer, in one
         ' transaction. The second runs only if the first returns 1, and any failure rolls back
         ' both.
-        str追加SQL = MakeSQL_IDO(mudtSyohn, intSU, 11, gint在庫振替CD, 1)
+        str追加SQL = MakeSQL_IDO(mudtSyohn, decSU, 11, gint在庫振替CD, 1)
         r = dbWrite(str追加SQL, trnMate)                                                'SQL実行
 
         If r = 1 Then
-            str追加SQL = MakeSQL_IDO(gobjSYOHN.mudtSYOHN(0), intSU, 12, gint在庫振替CD, 1)
+            str追加SQL = MakeSQL_IDO(gobjSYOHN.mudtSYOHN(0), decSU, 12, gint在庫振替CD, 1)
             r = dbWrite(str追加SQL, trnMate)                                            'SQL実行
         End If
 

@@ -192,7 +192,7 @@ Module mod廃棄
     ''' </summary>
     Private Function fncAdd廃棄バラ(ByVal udtM As clsIDOT.ClsIDOT.Data_M, ByVal udtSYOHN As clsSYOHN.mclsSYOHN.Data) As Integer
 
-        Dim blnParser As Boolean = True
+        Dim blnAddBara As Boolean = True
         Dim blnSYOHN As Boolean
         Dim udtBara As New clsIDOT.ClsIDOT.Data_M
         Dim ii As Integer = 0
@@ -224,7 +224,7 @@ Module mod廃棄
             End With
             blnSYOHN = gobjSYOHN.fnc商品_get()
 
-            If blnSYOHN = True Or blnParser = True Then
+            If blnSYOHN = True Or blnAddBara = True Then
                 udtBara.intLine = udtM.intLine
                 udtBara.intMKUBN = gobjSYOHN.mudtSYOHN(0).mintSETKUB
                 udtBara.intGYO = udtM.intGYO

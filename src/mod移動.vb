@@ -275,7 +275,7 @@ Module mod移動
         fncAdd移動明細 = intRet
     End Function
 
-    Private Function fncAdd移動バラ(udtM As Data_M, udtSYOHN As clsSYOHN.mclsSYOHN.Data, int入庫店 As Integer) As Integer
+    Private Function fncAdd移動バラ(udtM As Data_M, udtSYOHN As clsSYOHN.mclsSYOHN.Data, int出庫店 As Integer) As Integer
         Dim udtW As New Data_M
         Dim i As Integer
 
@@ -419,7 +419,7 @@ Module mod移動
                 .intHINBAN_N = gobjSYOHN.mudtSYOHN(0).mintHINBAN_N
                 .intCOLOR_N = gobjSYOHN.mudtSYOHN(0).mintCOLOR_N
 
-                If 0 < gint払い除外店舗 And gint払い除外店舗 <> int入庫店 Then
+                If 0 < gint払い除外店舗 And gint払い除外店舗 <> int出庫店 Then
                     .intHINBAN_N = udtM.intHINBAN_N
                 End If
 
@@ -556,17 +556,17 @@ Module mod移動
     Public Function MakeMonitorIdoSQL(lstKey As List(Of clsIDOT.ClsIDOT.Data_Key)) As String
         Dim SQL As String
         Dim S_Date() As Integer
-        Dim Atens() As Integer
+        Dim Tenpos() As Integer
         Dim Seqs() As Integer
 
         SQL = ""
 
         ReDim S_Date(lstKey.Count - 1)
-        ReDim Atens(lstKey.Count - 1)
+        ReDim Tenpos(lstKey.Count - 1)
         ReDim Seqs(lstKey.Count - 1)
         For i = 0 To lstKey.Count - 1
             S_Date(i) = lstKey(i).intS_DATE
-            Atens(i) = lstKey(i).intTENPO
+            Tenpos(i) = lstKey(i).intTENPO
             Seqs(i) = lstKey(i).intSEQ
         Next
 
@@ -596,7 +596,7 @@ Module mod移動
         SQL += "      A.KAISYA = " & gintIni会社
         ' Rows are matched on the exact keys (date, store and sequence of one key together).
         SQL += "  AND ( " & String.Join(" OR ", Enumerable.Range(0, lstKey.Count).Select(Function(j) _
-            "(A.S_DATE = " & S_Date(j) & " AND A.TENPO = " & Atens(j) & " AND A.SEQ = " & Seqs(j) & ")")) & " )"
+            "(A.S_DATE = " & S_Date(j) & " AND A.TENPO = " & Tenpos(j) & " AND A.SEQ = " & Seqs(j) & ")")) & " )"
         SQL += "  AND (A.DELDATE = 0 OR A.DELDATE = 99999999)"        '無効なデータは除外する
         ' Only top-level lines are shown; set components (BGYO <> 0) are excluded.
         SQL += "  AND A.BGYO = 0 "
