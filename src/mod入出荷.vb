@@ -34,25 +34,25 @@ Module mod入出荷
         intKUBN = 1
         ' Row type "82" makes the line kind 2, which the log calls shipping. Any other value gives
         ' kind 1.
-        If strRowData(0) = "82" Then intKUBN = 2
+        If strRowData(HtFldNum.区分) = "82" Then intKUBN = 2
 
         '//KEYセット
         mudtKey.intKAISYA = gintIni会社
         ' Each row overwrites the key, so the whole slip is written under the store of the last
         ' row added.
-        mudtKey.intTENPO = CInt(strRowData(1))
+        mudtKey.intTENPO = CInt(strRowData(HtFldNum.店番))
         mudtKey.intS_DATE = gintPC処理日
 
         '//明細セット
         udtHeader.intGYO = 0
         udtHeader.intKUBN = intKUBN                 '//  区分
         udtHeader.intGYO = 0                        '//  行№
-        udtHeader.intDENP = CInt(strRowData(3))     '//  伝票№
-        udtHeader.lngJAN = CLng(strRowData(4))      '//  JAN-CD
-        udtHeader.decKOSU = CDec(strRowData(5))     '//  個数
+        udtHeader.intDENP = CInt(strRowData(HtFldNum.汎用))     '//  伝票№
+        udtHeader.lngJAN = CLng(strRowData(HtFldNum.商品))      '//  JAN-CD
+        udtHeader.decKOSU = CDec(strRowData(HtFldNum.数量))     '//  個数
 
         udtHeader.intKOSI = 0                       '//  呼出詳細区分
-        udtHeader.intHTNO = CInt(strRowData(2))     '//  発注№
+        udtHeader.intHTNO = CInt(strRowData(HtFldNum.号機))     '//  発注№
 
         ' A zero-count line is not stored, but its record number is still kept below so the input
         ' row gets flagged with the rest of the slip.

@@ -33,7 +33,7 @@ Module mod棚番号
         strSQL_SYOHN_U = strSQL_SYOHN_U & " ,KOSTIME = " & gobjCommDB.mintSYSDATE_Time
         ' Column 3 is the shelf number, 1 the store and 4 the JAN; a non-numeric value makes CInt
         ' or CLng throw before Write is reached, so that exception is not caught here.
-        strSQL_SYOHN_U = strSQL_SYOHN_U & " ,TANABAN = " & CInt(strRowData(3))
+        strSQL_SYOHN_U = strSQL_SYOHN_U & " ,TANABAN = " & CInt(strRowData(HtFldNum.汎用))
         strSQL_SYOHN_U = strSQL_SYOHN_U & " ,TNMTNO = " & gintIni端末
         strSQL_SYOHN_U = strSQL_SYOHN_U & " ,PGMID  = '" & gstrPGMID & "'"
 
@@ -45,10 +45,10 @@ Module mod棚番号
         If gintSyohnTenpoLock = 1 Then
             strSQL_SYOHN_U = strSQL_SYOHN_U & "    and TENPO = 0"
         Else
-            strSQL_SYOHN_U = strSQL_SYOHN_U & "    and TENPO = " & CInt(strRowData(1))
+            strSQL_SYOHN_U = strSQL_SYOHN_U & "    and TENPO = " & CInt(strRowData(HtFldNum.店番))
         End If
 
-        strSQL_SYOHN_U = strSQL_SYOHN_U & "    and CD = " & CLng(strRowData(4))
+        strSQL_SYOHN_U = strSQL_SYOHN_U & "    and CD = " & CLng(strRowData(HtFldNum.商品))
 
         'SQLの発行
         intInsCount = Write(strSQL_SYOHN_U)
