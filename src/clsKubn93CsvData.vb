@@ -54,11 +54,11 @@ Public Class clsKubn93CsvData
 
         _ukin = 0
 
-        _t1enddate = 0
+        _t1strdate = 0
         _t1enddate = 0
         _t1ukin = 0
 
-        _t2enddate = 0
+        _t2strdate = 0
         _t2enddate = 0
         _t2ukin = 0
 
