@@ -432,61 +432,61 @@ Module mod売変31
         Dim strSQL As String = ""
         Dim lngJan As Long = 0
         Dim odrJan As OracleDataReader = Nothing
-        Dim subWhereClause As String = ""
+        Dim strWhereClause As String = ""
         Dim intTENPO As Integer = udtSyohn.mintTENPO
 
         ' Under gintSyohnTenpoLock = 1 the products are kept under store 0, as in Create_Syohn.
         If gintSyohnTenpoLock = 1 Then
             intTENPO = 0
         End If
-        subWhereClause = subWhereClause & " where KAISYA = " & gintIni会社.ToString
-        subWhereClause &= "   and TENPO = " & intTENPO.ToString
-        subWhereClause &= "   and SIIRE = " & udtSyohn.mintSIIRE.ToString
-        subWhereClause &= "   and MAKER = " & udtSyohn.mintMAKER.ToString
+        strWhereClause = strWhereClause & " where KAISYA = " & gintIni会社.ToString
+        strWhereClause &= "   and TENPO = " & intTENPO.ToString
+        strWhereClause &= "   and SIIRE = " & udtSyohn.mintSIIRE.ToString
+        strWhereClause &= "   and MAKER = " & udtSyohn.mintMAKER.ToString
         ' A blank part number is matched with IS NULL because Oracle stores an empty string as
         ' NULL, which is how Create_Syohn saves a blank trimmed value.
         If Trim(udtSyohn.mstrHINBAN) = "" Then
-            subWhereClause &= "   and HINBAN is null "
+            strWhereClause &= "   and HINBAN is null "
         Else
-            subWhereClause &= "   and HINBAN = '" & fncSQLStr(Trim(udtSyohn.mstrHINBAN)) & "'"
+            strWhereClause &= "   and HINBAN = '" & fncSQLStr(Trim(udtSyohn.mstrHINBAN)) & "'"
         End If
-        subWhereClause &= "   and BUMON = " & udtSyohn.mintBUMON.ToString
+        strWhereClause &= "   and BUMON = " & udtSyohn.mintBUMON.ToString
 
-        subWhereClause &= "   and DKIN = " & udtSyohn.mdecDKIN.ToString
-        subWhereClause &= "   and DKINS = " & udtSyohn.mdecDKINS.ToString
+        strWhereClause &= "   and DKIN = " & udtSyohn.mdecDKIN.ToString
+        strWhereClause &= "   and DKINS = " & udtSyohn.mdecDKINS.ToString
         ' The price is compared on the side that was keyed in, matching the comparison in
         ' Execte売変.
         If gintHT売価税種別 = 1 Then
-            subWhereClause &= "   and UKIN = " & udtNewSyohn.mdecUKIN.ToString
+            strWhereClause &= "   and UKIN = " & udtNewSyohn.mdecUKIN.ToString
         Else
-            subWhereClause &= "   and UKINS = " & udtNewSyohn.mdecUKINS.ToString
+            strWhereClause &= "   and UKINS = " & udtNewSyohn.mdecUKINS.ToString
         End If
         ' DELDATE = 0 limits the match to products not deleted. Create_Syohn always writes 0
         ' there.
-        subWhereClause &= "   and DELDATE = 0"
+        strWhereClause &= "   and DELDATE = 0"
 
         ' gblnColorNameType and gblnSizeNameType choose whether color and size are matched by
         ' name or by number. A blank name matches NULL or a single space.
         If gblnColorNameType Then
             If Trim(udtSyohn.mstrCOLOR) = "" Then
-                subWhereClause &= "   and ( COLOR is null or COLOR = ' ' )"
+                strWhereClause &= "   and ( COLOR is null or COLOR = ' ' )"
             Else
-                subWhereClause &= "   and COLOR = '" & fncSQLStr(udtSyohn.mstrCOLOR) & "'"
+                strWhereClause &= "   and COLOR = '" & fncSQLStr(udtSyohn.mstrCOLOR) & "'"
             End If
         Else
-            subWhereClause &= "   and COLONO = " & udtSyohn.mintCOLONO.ToString
+            strWhereClause &= "   and COLONO = " & udtSyohn.mintCOLONO.ToString
         End If
         If gblnSizeNameType Then
             If Trim(udtSyohn.mstrSSIZE) = "" Then
-                subWhereClause &= "   and ( SSIZE is null or SSIZE = ' ' )"
+                strWhereClause &= "   and ( SSIZE is null or SSIZE = ' ' )"
             Else
-                subWhereClause &= "   and SSIZE = '" & fncSQLStr(udtSyohn.mstrSSIZE) & "'"
+                strWhereClause &= "   and SSIZE = '" & fncSQLStr(udtSyohn.mstrSSIZE) & "'"
             End If
         Else
-            subWhereClause &= "   and SIZENO = " & udtSyohn.mintSIZENO.ToString
+            strWhereClause &= "   and SIZENO = " & udtSyohn.mintSIZENO.ToString
         End If
         strSQL &= " select CD from SYOHN"
-        strSQL &= subWhereClause
+        strSQL &= strWhereClause
         ' Any one matching row will do; the first row Oracle returns is taken.
         strSQL &= "   and ROWNUM = 1"    'MAXでなければ[OR]でOK.
 
