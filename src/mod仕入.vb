@@ -20,7 +20,6 @@ Module mod仕入
         Dim udtM As New clsSITZ.ClsSITZ.Data_M
         Dim intSIIRE_Def As Integer = 0
         Dim intKUBN As Integer = 1
-        Dim intHinbanSiire As Integer = 0
         Dim intCyouai As Integer = 0
         Dim intTaxComp As Integer = 0
         Dim intTaxKubun As Integer = 0
@@ -39,14 +38,14 @@ Module mod仕入
             intKUBN = 11
         End If
 
-        If String.IsNullOrWhiteSpace(strRowData(HtFldNum.帳合)) = False Then intHinbanSiire = CInt(strRowData(HtFldNum.帳合)) '品番コードは"空"の場合あり。
+        If String.IsNullOrWhiteSpace(strRowData(HtFldNum.帳合)) = False Then intCyouai = CInt(strRowData(HtFldNum.帳合)) '帳合コードは"空"の場合あり。
         If String.IsNullOrWhiteSpace(strRowData(HtFldNum.仕入)) = False Then intSIIRE_Def = CInt(strRowData(HtFldNum.仕入)) '仕入先のコードは必須
 
         ' The row's supplier and the item-number supplier must agree. With gblnErrOK the row
         ' continues flagged with -14; otherwise it is rejected with -4. An empty item-number
         ' supplier counts as a mismatch.
-        If intSIIRE_Def <> intHinbanSiire Then
-            If intHinbanSiire = 0 Then
+        If intSIIRE_Def <> intCyouai Then
+            If intCyouai = 0 Then
                 If gblnErrOK Then
                     intErr = -14
                 Else
@@ -55,7 +54,7 @@ Module mod仕入
             Else
                 gobjSIIRE.mudtSIIRE = New clsSIIRE.mclsSIIRE.Data(0) {}
                 gobjSIIRE.mudtSIIRE(0).mintKAISYA = gintIni会社
-                gobjSIIRE.mudtSIIRE(0).mintCD = intHinbanSiire
+                gobjSIIRE.mudtSIIRE(0).mintCD = intCyouai
 
                 blnHit = gobjSIIRE.fnc仕入先_get()
                 If blnHit = False Then
@@ -97,7 +96,7 @@ Module mod仕入
             ' When gint帳合先Type is 1, the supplier master's CYOUAI replaces the item-number
             ' supplier read from the row.
             If gint帳合先Type = 1 Then
-                intHinbanSiire = gobjSIIRE.mudtSIIRE(0).mintCYOUAI
+                intCyouai = gobjSIIRE.mudtSIIRE(0).mintCYOUAI
             End If
         End If
 
@@ -131,7 +130,7 @@ Module mod仕入
             ' A six-character row value becomes an eight-digit integer with 20 in front.
             .intDDATE = CInt("20" & strRowData(HtFldNum.日付))
             .intDENP = CInt(strRowData(HtFldNum.汎用))
-            .intCYOUAI = intHinbanSiire
+            .intCYOUAI = intCyouai
         End With
 
         ' The person in charge is held on the shared object, so the last row processed sets it for
